@@ -65,7 +65,7 @@ Class CustomSlideTemplate
         ' Manual slides never show the heading row.
         RowDefinitionHeading.Height = New GridLength(0)
 
-        For Each Text In TextElements
+        For Each Text As String In TextElements
             Dim t1 As New TextBlock
             t1.TextAlignment = TextAlignment.Center
             t1.TextWrapping = TextWrapping.Wrap

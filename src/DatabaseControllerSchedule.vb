@@ -618,7 +618,7 @@ Public Class DatabaseControllerSchedule
             ' Parameters are named @input1, @input2 and so on in list order. A query must use
             ' exactly those names.
             Dim I As Integer = 1
-            For Each Input In InputList
+            For Each Input As String In InputList
                 command.Parameters.Add(New SQLite.SQLiteParameter("@input" & I, Input))
                 I += 1
             Next
@@ -652,7 +652,7 @@ Public Class DatabaseControllerSchedule
             conn.Open()
             command.CommandText = Query
             Dim I As Integer = 1
-            For Each Input In InputList
+            For Each Input As String In InputList
                 command.Parameters.Add(New SQLite.SQLiteParameter("@input" & I, Input))
                 I += 1
             Next

@@ -82,7 +82,7 @@ Public Class DownloadFixture
 
     Private Sub bgwRegion_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles bgwRegion.DoWork
         CurrentDBResultRegion.Clear()
-        Threading.Thread.Sleep(1000)
+        System.Threading.Thread.Sleep(1000)
         CurrentDBResultRegion = ConnectDatabase(QueryGetRegionsBySeason, CurrentSeason) 'Set all regions for selected season as default list
     End Sub
 

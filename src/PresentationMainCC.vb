@@ -339,7 +339,7 @@ Public Class PresentationMainCC
                 ' that screen's working area.
                 If System.Windows.Forms.Screen.AllScreens.Count > 1 Then
                     Presentation.WindowState = System.Windows.WindowState.Normal
-                    Presentation.Left = System.Windows.Forms.Screen.AllScreens.Item(1).WorkingArea.Left + 1
+                    Presentation.Left = System.Windows.Forms.Screen.AllScreens(1).WorkingArea.Left + 1
                     ShowSecondScreenMessage()
                 End If
                 Presentation.InitialisePresentation()
@@ -374,7 +374,7 @@ Public Class PresentationMainCC
     Private Sub HyperlinkSecondScreenMessage_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles HyperlinkSecondScreenMessage.Click
         HideSecondScreenMessage()
         Presentation.SetFullScreen(False)
-        Presentation.Left = System.Windows.Forms.Screen.AllScreens.Item(0).WorkingArea.Left + 1
+        Presentation.Left = System.Windows.Forms.Screen.AllScreens(0).WorkingArea.Left + 1
         Presentation.Activate()
         Presentation.Focus()
         If Controller.Preferences.FullScreen Then

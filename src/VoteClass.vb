@@ -28,7 +28,7 @@ Public Class VoteClass
             ' In demo mode the path is accepted without the file existing.
             If System.IO.File.Exists(value) Or Controller.IsDemoMode Then
                 VoteFileLocation = value
-                VoteFileName = IO.Path.GetFileNameWithoutExtension(value)
+                VoteFileName = System.IO.Path.GetFileNameWithoutExtension(value)
             Else
                 ' A missing file clears the loaded votes too, not only the path.
                 ClearVotes()
@@ -587,7 +587,7 @@ Public Class VoteClass
                     Next
             End Select
             ' A report name not listed above writes an empty file.
-            IO.File.WriteAllLines(SaveLocation, ExportStringList)
+            System.IO.File.WriteAllLines(SaveLocation, ExportStringList)
             System.Windows.MessageBox.Show("Export Successful")
         Catch ex As Exception
             Controller.LogEvent("VoteClass - ExportToCSV", ex.Message)
@@ -795,8 +795,10 @@ Public Class VoteClass
             End Select
 
 
-            'Print to PDF
-            Dim help As PdfDocumentRenderer = New PdfDocumentRenderer(False, PdfSharp.Pdf.PdfFontEmbedding.Default)
+            'Print to PDF. Tahoma is not among the Windows fonts PDFsharp resolves itself: the fallback resolver supplies a face.
+            PdfSharp.Fonts.GlobalFontSettings.UseWindowsFontsUnderWindows = True
+            If PdfSharp.Fonts.GlobalFontSettings.FallbackFontResolver Is Nothing Then PdfSharp.Fonts.GlobalFontSettings.FallbackFontResolver = New PdfSharp.Snippets.Font.FailsafeFontResolver()
+            Dim help As PdfDocumentRenderer = New PdfDocumentRenderer()
             help.Document = pdf
             help.RenderDocument()
             help.PdfDocument.Save(SaveLocation)

@@ -17,20 +17,6 @@ Imports System.Windows.Media.Animation
 Partial Public Class VoteCount
     Inherits System.Windows.Window
 
-    Friend WithEvents ButtonFullLeaderboard As System.Windows.Controls.Button
-    Friend WithEvents ButtonPreviousRound As System.Windows.Controls.Button
-    Friend WithEvents TextBoxRound As System.Windows.Controls.TextBox
-    Friend WithEvents ButtonNextRound As System.Windows.Controls.Button
-    Friend WithEvents TextBlockPresentationTitle As System.Windows.Controls.TextBlock
-    Friend WithEvents ComboBoxPresentationTitle As System.Windows.Controls.ComboBox
-    Friend WithEvents ButtonPreviousMatch As System.Windows.Controls.Button
-    Friend WithEvents ButtonNextMatch As System.Windows.Controls.Button
-    Friend WithEvents GridVotes As System.Windows.Controls.Grid
-    Friend WithEvents ButtonContinuePresentation As System.Windows.Controls.Button
-    Friend WithEvents TextBlockContinuePresentationText As System.Windows.Controls.TextBlock
-    Friend WithEvents DockPanelFinalResults As System.Windows.Controls.DockPanel
-    Friend WithEvents ContentControlFinalResults As System.Windows.Controls.ContentControl
-    Friend WithEvents ViewboxFinalResultsButtons As System.Windows.Controls.Viewbox
 
 
     Private Sub VoteCount_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded

@@ -9,46 +9,6 @@ Imports System.Windows.Threading
 Partial Public Class VoteCount
     Inherits Window
 
-    Friend WithEvents WindowVoteCount As VoteCount
-    Friend WithEvents GridWrapper As Grid
-    Friend WithEvents RowDefinitionHeader As RowDefinition
-    Friend WithEvents RowDefinitionLeaderboardExtension As RowDefinition
-    Friend WithEvents RowDefinitionSponsorBar As RowDefinition
-    Friend WithEvents BorderLeaderboard As Border
-    Friend WithEvents BorderLeaderboardGradient0 As GradientStop
-    Friend WithEvents BorderLeaderboardGradient1 As GradientStop
-    Friend WithEvents TextBlockLeaderboardHeading As TextBlock
-    Friend WithEvents TextBlockLeaderboardPlayerName1 As TextBlock
-    Friend WithEvents TextBlockLeaderboardPlayerName2 As TextBlock
-    Friend WithEvents TextBlockLeaderboardPlayerName3 As TextBlock
-    Friend WithEvents TextBlockLeaderboardPlayerName4 As TextBlock
-    Friend WithEvents TextBlockLeaderboardPlayerName5 As TextBlock
-    Friend WithEvents TextBlockLeaderboardPlayerTotal1 As TextBlock
-    Friend WithEvents TextBlockLeaderboardPlayerTotal2 As TextBlock
-    Friend WithEvents TextBlockLeaderboardPlayerTotal3 As TextBlock
-    Friend WithEvents TextBlockLeaderboardPlayerTotal4 As TextBlock
-    Friend WithEvents TextBlockLeaderboardPlayerTotal5 As TextBlock
-    Friend WithEvents ImageLeaderboardPlayerPicture1 As Image
-    Friend WithEvents ImageLeaderboardPlayerPicture2 As Image
-    Friend WithEvents ImageLeaderboardPlayerPicture3 As Image
-    Friend WithEvents ImageLeaderboardPlayerPicture4 As Image
-    Friend WithEvents ImageLeaderboardPlayerPicture5 As Image
-    Friend WithEvents BorderSponsorImageWrapper As Border
-    Friend WithEvents DockPanelSponsorImageWrapper As Grid
-    Friend WithEvents ImageSponsor1 As Image
-    Friend WithEvents ImageSponsor2 As Image
-    Friend WithEvents BorderHeader As Border
-    Friend WithEvents BorderHeaderGradient0 As GradientStop
-    Friend WithEvents BorderHeaderGradient1 As GradientStop
-    Friend WithEvents DockPanelHeader As Grid
-    Friend WithEvents WrapPanelRoundWrapper As WrapPanel
-    Friend WithEvents TextBlockRoundHeading As TextBlock
-    Friend WithEvents TextBlockTotalRounds As TextBlock
-    Friend WithEvents WrapPanelHeaderRight As WrapPanel
-    Friend WithEvents TextBlockTrialMessage As TextBlock
-    Friend WithEvents ImageHeader As Image
-    Friend WithEvents GridPresentationHeader As Grid
-    Friend WithEvents ViewboxPresentationTitle As Viewbox
 
     ''' <summary>
     ''' Automatically advances the interface. Run by the Autorun timer
