@@ -859,6 +859,9 @@ Partial Public Class Main2
 
 #Region "File Menu"
     Private Sub Main_Closing(sender As Object, e As CancelEventArgs) Handles MyBase.Closing
+        ' Other windows, such as the presentation window that PresentationMainCC keeps, would keep the
+        ' program running.
+        Application.Current.Shutdown()
     End Sub
 
     Private Sub MenuItemFileOpenProjectFolder_Click(sender As Object, e As RoutedEventArgs) Handles MenuItemFileOpenProjectFolder.Click
