@@ -45,8 +45,8 @@ Partial Public Class VoteCount
     Private Sub ToggleVoteTotalsVisibility(Optional OverwriteState As String = "")
 
 
-        'Add or remove the number of votes
-        If VoteTotalsHidden = True Or OverwriteState = "Show" Then
+        'Add or remove the number of votes. An empty argument toggles, "Show" shows and any other value hides.
+        If (VoteTotalsHidden = True And OverwriteState = "") Or OverwriteState = "Show" Then
 
             'Revealing the totals
 
@@ -272,8 +272,8 @@ Partial Public Class VoteCount
     ''' <param name="OverwriteState">Accepts an optional string input. If set to "Show", will unconditionally show the top5.</param>
     Public Sub ToggleTop5LeaderboardVisibility(Optional OverwriteState As String = "")
 
-        ' Only "Show" is read; any other value, including "Hide", toggles from the current state.
-        If Top5LeaderboardHidden = True Or OverwriteState = "Show" Then
+        ' An empty argument toggles, "Show" shows and any other value, such as "Hide", hides.
+        If (Top5LeaderboardHidden = True And OverwriteState = "") Or OverwriteState = "Show" Then
 
             'Top5 is currently not visible, so we need to show it
 

@@ -30,6 +30,7 @@ Partial Public Class VoteCount
                 If Not Controller.IsTrialLicence() And Not Controller.IsDemoMode() Then
                     TextBlockTrialMessage.Visibility = Visibility.Hidden
                 Else
+                    TextBlockTrialMessage.Visibility = Visibility.Visible
                     ImageHeader.Visibility = Visibility.Hidden
                 End If
                 WindowVoteCount.Cursor = Cursors.None
@@ -332,7 +333,10 @@ Partial Public Class VoteCount
 
                     ' Row 0 is the "0 Votes" row defined in markup and is kept. Removing index 1
                     ' repeatedly leaves only row 0, whatever number of rows the last presentation
-                    ' built.
+                    ' built; the children of those rows go with them.
+                    For Each RowChild As UIElement In GridVotes.Children.Cast(Of UIElement).Where(Function(c) Grid.GetRow(c) > 0).ToList()
+                        GridVotes.Children.Remove(RowChild)
+                    Next
                     For k = 1 To rowCountGridVotes - 1
                         GridVotes.RowDefinitions.RemoveAt(1)
                     Next
@@ -540,8 +544,8 @@ Partial Public Class VoteCount
                     TextBlockMatchName.Text = "No Votes In Selected Vote File"
                 End If
 
-                ' This shows as, for example, "\12" beside the current round box.
-                TextBlockTotalRounds.Text = "\" & Votes.GetTotalRounds()
+                ' This shows as, for example, "/12" beside the current round box.
+                TextBlockTotalRounds.Text = "/" & Votes.GetTotalRounds()
                 ' An AutoHideTotalsRound of 0 disables auto-hide. With 10, totals are hidden when
                 ' starting at round 10 or later. Otherwise totals are shown again only if they are
                 ' currently hidden.
