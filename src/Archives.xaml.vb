@@ -115,6 +115,9 @@ Public Class Archives
                     ' export all rebuild the path by appending ".csv".
                     temp_CurrentRadioButton.Content = IO.Path.GetFileNameWithoutExtension(File)
                     temp_CurrentRadioButton.Margin = (New Thickness(4))
+                    ' PreviewVoteFile reads the file name from the ToolTip.
+                    temp_CurrentRadioButton.ToolTip = temp_CurrentRadioButton.Content
+                    AddHandler temp_CurrentRadioButton.MouseDoubleClick, AddressOf PreviewVoteFile
                     AddHandler temp_CurrentRadioButton.Checked, AddressOf ArchiveVoteFileSelected
                     AddHandler temp_CurrentRadioButton.Unchecked, AddressOf ArchiveVoteFileUnselected
                     ' All file buttons share this panel, so WPF groups them and checking one
@@ -366,7 +369,7 @@ Public Class Archives
                 tempBaseView.Width = 600
                 tempBaseView.Height = 400
                 ' The title uses the selected file's name without its extension.
-                tempBaseView.Title = SelectedArchiveVoteFiles(0) & " Leaderboard"
+                tempBaseView.DTitle = SelectedArchiveVoteFiles(0) & " Leaderboard"
                 BaseWindowContents.Content = tempLeaderBoard
                 tempBaseView.Content = BaseWindowContents
                 tempBaseView.ShowDialog()
@@ -403,8 +406,8 @@ Public Class Archives
     End Sub
 
     ''' <summary>
-    ''' One handler serves all three Export items. The item's Header ("Players", "Leaderboard" or
-    ''' "All Votes") is passed both as part of the export name and as the export type, so renaming a
+    ''' One handler serves all three Export items. The item's Header ("Players with Votes", "Full
+    ''' Leaderboard" or "All Votes", the report names VoteClass knows) is passed both as part of the export name and as the export type, so renaming a
     ''' menu header changes what ExportData is asked for.
     ''' </summary>
     Private Sub MenuItemExportLeaderboard_Click(sender As Object, e As RoutedEventArgs) Handles MenuItemExportPlayers.Click, MenuItemExportLeaderboard.Click, MenuItemExportAllVotes.Click

@@ -193,7 +193,7 @@ Class CustomSlideTemplate
         For i As Integer = 0 To GlobalTextElements.Count - 1
             GlobalTextElements(i).VerticalAlignment = VerticalAlignment.Center
             If GlobalTextElements(i).Text.Count > 1400 Then
-                GlobalTextElements(i).Width = 50
+                GlobalTextElements(i).Width = 500
             ElseIf GlobalTextElements(i).Text.Count > 500 Then
                 GlobalTextElements(i).Width = 350
             ElseIf GlobalTextElements(i).Text.Count > 300 Then

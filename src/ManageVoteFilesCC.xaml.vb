@@ -120,9 +120,11 @@ Public Class ManageVoteFilesCC
         End If
     End Sub
 
-    Private Sub MenuItemCreateBuilder_Click(sender As Object, e As RoutedEventArgs) Handles MenuItemCreateBuilder.Click
+    Private Sub MenuItemCreateBuilder_Click(sender As Object, e As RoutedEventArgs) Handles MenuItemCreateBuilder.Click, MenuItemCreateDownloadFixture.Click
         If Directory.Exists(Controller.Preferences.ProjectFolder) Then
-            Dim NewVotes As New CreateVotesFile
+            ' Both windows write a vote file into the Votes folder.
+            Dim NewVotes As Window
+            If sender Is MenuItemCreateDownloadFixture Then NewVotes = New DownloadFixture Else NewVotes = New CreateVotesFile
             NewVotes.ShowDialog()
             UpdateDivisionList()
         Else

@@ -726,7 +726,7 @@ Public Class ModifyVotesCC
                     Next
                     Dim Dialog As New Dialog
                     Dialog.Heading = "Please ensure all names are correct and there are no misspellings/duplicates."
-                    Dialog.Title = "Validate Players"
+                    Dialog.DTitle = "Validate Players"
                     Dialog.Message = AllPlayersString
                     Dialog.ShowDialog()
                 Else

@@ -73,6 +73,8 @@ Public Class PresentationImages
             ' leaves visible.
             ComboBoxImageGroupSponsor.Visibility = Windows.Visibility.Collapsed
             ComboBoxImageGroupPlayer.Visibility = Windows.Visibility.Collapsed
+            ' Its Checked handler sets the image category that Add Group and Import Sample Images act on.
+            RadioButtonImageTypeBackground.IsChecked = True
 
             ' The background, sponsor and player lists are built through the group combo selection
             ' handlers. The logo has no group, so it is built directly.

@@ -295,7 +295,7 @@ Public Class ScheduleSettings
                 dialogText = "Remove Vote File '" & Item("VoteFileName") & "' from Schedule?" & Environment.NewLine &
                     "Note: This will not delete the vote file from your computer, it will just be removed from this schedule."
             ElseIf Item("PresentationType") = "CustomSlideGroup" Then
-                dialogText = "Remove Custom Slide Group '" & Item("CustomSlideGroupID") & "' from Schedule?" & Environment.NewLine &
+                dialogText = "Remove Custom Slide Group '" & Controller.DatabaseCustomSlides.GetCustomSlideGroupNameByGroupID(Item("CustomSlideGroupID")) & "' from Schedule?" & Environment.NewLine &
                     "Note: This will not delete the custom slides from your computer, it will just be removed from this schedule."
             Else
                 dialogText = "Remove Schedule Item?"

@@ -136,7 +136,7 @@ Public Class VoteClass
                 Else
                     Dim ErrorDialog As New Dialog()
                     ErrorDialog.Heading = "The following errors were found."
-                    ErrorDialog.Title = "Validate Results File"
+                    ErrorDialog.DTitle = "Validate Results File"
                     ErrorDialog.Message = ErrorMessage
                     ErrorDialog.ShowDialog()
                     FullVotes = {}
