@@ -407,8 +407,9 @@ Public Class Archives
 
     ''' <summary>
     ''' One handler serves all three Export items. The item's Header ("Players with Votes", "Full
-    ''' Leaderboard" or "All Votes", the report names VoteClass knows) is passed both as part of the export name and as the export type, so renaming a
-    ''' menu header changes what ExportData is asked for.
+    ''' Leaderboard" or "All Votes", the report names VoteClass knows) is passed both as part of the
+    ''' export name and as the export type, so renaming a menu header changes what ExportData is
+    ''' asked for.
     ''' </summary>
     Private Sub MenuItemExportLeaderboard_Click(sender As Object, e As RoutedEventArgs) Handles MenuItemExportPlayers.Click, MenuItemExportLeaderboard.Click, MenuItemExportAllVotes.Click
 

@@ -103,6 +103,10 @@ Public Class Tutorial
                     CheckBoxAlwaysShow.IsChecked = Controller.Preferences.ShowTutorialEnteringVotes
                     RadioButtonTutorialSectionEnteringVotes.IsChecked = True
                     CurrentTutorialSectionName = "EnteringVotes"
+                Case "ManageVoteFiles"
+                    CurrentContentControl = New TutorialManageVoteFiles
+                    RadioButtonTutorialSectionManageVoteFiles.IsChecked = True
+                    CurrentTutorialSectionName = "ManageVoteFiles"
                 Case "EditAsCSV"
                     CurrentContentControl = New TutorialEditAsCSV
                     RadioButtonTutorialSectionEditAsCSV.IsChecked = True
@@ -153,6 +157,7 @@ Public Class Tutorial
                 Case "CreatingFixture"
                 Case "EnteringVotes"
                     Controller.Preferences.ShowTutorialEnteringVotes = CheckBoxAlwaysShow.IsChecked
+                Case "ManageVoteFiles"
                 Case "EditAsCSV"
                 Case "Archiving"
                 Case "Backups"
@@ -212,6 +217,11 @@ Public Class Tutorial
 
     Private Sub RadioButtonTutorialSectionEnteringVotes_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles RadioButtonTutorialSectionEnteringVotes.Click
         UpdateTutorialContent("EnteringVotes")
+        HideAlwaysShowButton()
+    End Sub
+
+    Private Sub RadioButtonTutorialSectionManageVoteFiles_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles RadioButtonTutorialSectionManageVoteFiles.Click
+        UpdateTutorialContent("ManageVoteFiles")
         HideAlwaysShowButton()
     End Sub
 
