@@ -795,9 +795,13 @@ Public Class VoteClass
             End Select
 
 
-            'Print to PDF. Tahoma is not among the Windows fonts PDFsharp resolves itself: the fallback resolver supplies a face.
-            PdfSharp.Fonts.GlobalFontSettings.UseWindowsFontsUnderWindows = True
-            If PdfSharp.Fonts.GlobalFontSettings.FallbackFontResolver Is Nothing Then PdfSharp.Fonts.GlobalFontSettings.FallbackFontResolver = New PdfSharp.Snippets.Font.FailsafeFontResolver()
+            'Print to PDF
+            ' Tahoma is not among the Windows fonts that PDFsharp resolves itself, so a fallback
+            ' resolver supplies a face. Both settings are made once, before the first export.
+            If PdfSharp.Fonts.GlobalFontSettings.FallbackFontResolver Is Nothing Then
+                PdfSharp.Fonts.GlobalFontSettings.UseWindowsFontsUnderWindows = True
+                PdfSharp.Fonts.GlobalFontSettings.FallbackFontResolver = New PdfSharp.Snippets.Font.FailsafeFontResolver()
+            End If
             Dim help As PdfDocumentRenderer = New PdfDocumentRenderer()
             help.Document = pdf
             help.RenderDocument()
