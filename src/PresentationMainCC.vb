@@ -345,9 +345,7 @@ Public Class PresentationMainCC
                 Presentation.InitialisePresentation()
                 Presentation.Show()
                 ' Full screen is applied after Show, once the window sits on its chosen screen.
-                If Controller.Preferences.FullScreen Then
-                    Presentation.SetFullScreen(True)
-                End If
+                Presentation.SetFullScreen(Controller.Preferences.FullScreen)
             End If
         Catch ex As Exception
             Controller.LogEvent("PresentationMain - Begin Presentation", ex)
