@@ -676,6 +676,7 @@ Partial Public Class Main2
             ' notice therefore stays visible only for expired or demo status.
             TextBlockDateTampering.Visibility = Windows.Visibility.Collapsed
             TextBlockExportLicenceFile.Visibility = Windows.Visibility.Visible
+            HyperlinkRunRenewLicence.Text = "Renew Licence"
             Dim LicenceDetails As Dictionary(Of String, String) = Controller.GetLicenceDetails(Nothing)
             'Trying to get long licence name to fit into top tray area. If licence name contains a | character. Split string into each line and add each line to a new TextBlock Control
             TextBlockLicenceName.Text = ""
@@ -721,6 +722,7 @@ Partial Public Class Main2
         ElseIf LicenceStatus = 0 Then
             'Expired licence
             TextBlockDemoModeDesc.Visibility = Windows.Visibility.Collapsed
+            HyperlinkRunRenewLicence.Text = "Renew Licence"
             Controller.LogEvent("Main - Validate Licence", "Saved Licence Expired")
             Dim LicenceDetails As Dictionary(Of String, String) = Controller.GetLicenceDetails(Nothing)
             TextBlockLicenceName.Text = LicenceDetails.Item("Name")

@@ -262,6 +262,7 @@ Partial Public Class PreferencesDialog
         If Controller.Preferences.AutoHideTotalsRound > 0 Then
             CheckBoxAutoHideTotals.IsChecked = True
             TextBoxAutoHideTotalsRound.Text = Controller.Preferences.AutoHideTotalsRound
+            WrapPanelAutoHideTotalsRound.Visibility = Windows.Visibility.Visible
         Else
             CheckBoxAutoHideTotals.IsChecked = False
             ' Hidden, rather than Collapsed, keeps the panel's layout space, so nothing shifts

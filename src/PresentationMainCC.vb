@@ -450,6 +450,7 @@ Public Class PresentationMainCC
     End Sub
 
     Private Sub TabControlPresentationOptions_SelectionChanged(sender As Object, e As System.Windows.Controls.SelectionChangedEventArgs) Handles TabControlPresentationOptions.SelectionChanged
+        If e.OriginalSource IsNot TabControlPresentationOptions Then Return
         ' Saving here keeps Preferences tab edits when the user moves to another tab.
         CheckIfPreferencesChanged()
         If TabItemPreferences.IsSelected Then
