@@ -70,7 +70,7 @@ Public Class Controller
             mySmtpClient.UseDefaultCredentials = False
             mySmtpClient.Credentials = New System.Net.NetworkCredential("application@tallyapp.example", "YOUR_SMTP_PASSWORD")
             mySmtpClient.Port = 587
-            mySmtpClient.EnableSsl = False
+            mySmtpClient.EnableSsl = True
             mySmtpClient.Host = "mail.tallyapp.example"
             MyMailMessage = New System.Net.Mail.MailMessage
 
@@ -442,7 +442,9 @@ Public Class Controller
 
             Dim xmldoc As New XmlDocument
 
-            xmldoc.LoadXml(sr.ReadToEnd())
+            Using sr
+                xmldoc.LoadXml(sr.ReadToEnd())
+            End Using
 
             Dim XMLNodes As XmlNodeList = xmldoc.GetElementsByTagName("Message")
 
@@ -500,7 +502,8 @@ Public Class Controller
 
         Dim RotateFlipVal As RotateFlipType = RotateFlipType.RotateNoneFlipNone
 
-        Dim currentImage As Bitmap = System.Drawing.Bitmap.FromFile(ImagePath)
+        Dim currentImage As Bitmap = System.Drawing.Bitmap.FromStream(New MemoryStream(File.ReadAllBytes(ImagePath)))
+        Dim OriginalFormat As ImageFormat = currentImage.RawFormat
 
         Dim propertyItems As PropertyItem() = currentImage.PropertyItems
         For Each item As PropertyItem In propertyItems
@@ -518,17 +521,25 @@ Public Class Controller
                         RotateFlipVal = RotateFlipType.Rotate270FlipNone
                 End Select
                 currentImage.RotateFlip(RotateFlipVal)
+                ' The pixels are now upright, so the tag says so and the file is written back.
+                item.Value = BitConverter.GetBytes(CShort(1))
+                currentImage.SetPropertyItem(item)
             End If
         Next
+        If RotateFlipVal <> RotateFlipType.RotateNoneFlipNone Then
+            currentImage.Save(ImagePath, OriginalFormat)
+        End If
+        currentImage.Dispose()
 
     End Sub
 
     Public Function LoadImageIntoCache(ByVal ImageURL As String, Optional ByVal NewHeight As Integer = 0) As Windows.Media.Imaging.BitmapImage
 
-        Dim ImageStream As New FileStream(ImageURL, FileMode.Open)
-        Dim OriginalImage As System.Drawing.Image = System.Drawing.Image.FromStream(ImageStream, False, False)
-        Dim OriginalHeight As Integer = OriginalImage.Height
-        ImageStream.Close()
+        Dim OriginalHeight As Integer
+        Using ImageStream As New FileStream(ImageURL, FileMode.Open), OriginalImage As System.Drawing.Image = System.Drawing.Image.FromStream(ImageStream, False, False)
+            OriginalHeight = OriginalImage.Height
+        End Using
+
 
         Dim NewImage As New Windows.Media.Imaging.BitmapImage
         NewImage.BeginInit()

@@ -18,7 +18,8 @@ Public Class ConvertVotesMyNetball
     ''' <summary>
     ''' Runs in stages: collect team names, let the user confirm the codes, convert each round row,
     ''' then ask for a file name and write to the votes folder. Any exception during conversion is
-    ''' logged and shown, and then the save stage runs with whatever rows were converted before it.
+    ''' logged and shown, and then nothing is saved.
+
     ''' </summary>
     Private Sub ButtonConvert_Click(sender As Object, e As RoutedEventArgs) Handles ButtonConvert.Click
         Dim fileStrings As String()
@@ -54,8 +55,8 @@ Public Class ConvertVotesMyNetball
                                     ' The default code is the first 3 letters. If another team
                                     ' already uses that code, the first 4 letters are tried.
                                     ' Otherwise the code is left blank for the user to enter.
-                                    If Not players.ContainsValue(tmpTeamName.Substring(0, 3)) Then
-                                        players.Add(tmpTeamName, tmpTeamName.Substring(0, 3))
+                                    If Not players.ContainsValue(Strings.Left(tmpTeamName, 3)) Then
+                                        players.Add(tmpTeamName, Strings.Left(tmpTeamName, 3))
                                     ElseIf tmpTeamName.Count >= 4 AndAlso Not players.ContainsValue(tmpTeamName.Substring(0, 4)) Then
                                         players.Add(tmpTeamName, tmpTeamName.Substring(0, 4))
                                     Else
@@ -122,15 +123,15 @@ Public Class ConvertVotesMyNetball
                     playerLbl.ToolTip = player.Key
                     playerLbl.TextTrimming = TextTrimming.CharacterEllipsis
 
-                    ' Each text box is registered in this window's name scope so it can be found
-                    ' again after the dialog closes. RegisterName throws if the name is already
-                    ' registered, so a name left over from an earlier Convert click is removed
-                    ' first.
-                    Dim nameControl = FindName("TextBoxShortTeamCode_" & Text.RegularExpressions.Regex.Replace(player.Key, "[^a-zA-z0-9]", ""))
+                    ' Each text box is registered in this window's name scope under its row number
+                    ' so it can be found again after the dialog closes. RegisterName throws if the
+                    ' name is already registered, so a name left over from an earlier Convert click
+                    ' is removed first.
+                    Dim nameControl = FindName("TextBoxShortTeamCode_" & cnt)
                     If nameControl IsNot Nothing Then
-                        UnregisterName("TextBoxShortTeamCode_" & Text.RegularExpressions.Regex.Replace(player.Key, "[^a-zA-z0-9]", ""))
+                        UnregisterName("TextBoxShortTeamCode_" & cnt)
                     End If
-                    RegisterName("TextBoxShortTeamCode_" & Text.RegularExpressions.Regex.Replace(player.Key, "[^a-zA-z0-9]", ""), playerTxtBox)
+                    RegisterName("TextBoxShortTeamCode_" & cnt, playerTxtBox)
 
                     Grid.SetColumn(playerLbl, 0)
                     Grid.SetColumn(playerTxtBox, 1)
@@ -168,9 +169,10 @@ Public Class ConvertVotesMyNetball
 
                 Dim updatedPlayers As New Dictionary(Of String, String)
                 For Each player As KeyValuePair(Of String, String) In players
-                    ' Rebuilds the map from the edited text boxes. A code cleared by the user
-                    ' becomes an empty string, and those players are written without a code.
-                    updatedPlayers.Add(player.Key, FindName("TextBoxShortTeamCode_" & Text.RegularExpressions.Regex.Replace(player.Key, "[^a-zA-z0-9]", "")).Text)
+                    ' Rebuilds the map from the edited text boxes, read in the order their rows
+                    ' were built. A code cleared by the user becomes an empty string, and those
+                    ' players are written without a code.
+                    updatedPlayers.Add(player.Key, FindName("TextBoxShortTeamCode_" & updatedPlayers.Count).Text)
                 Next
                 players = updatedPlayers
 
@@ -206,7 +208,7 @@ Public Class ConvertVotesMyNetball
                                     Dim PlayerBreakdown = Split(vote, " ", 2)
                                     If PlayerBreakdown.Count = 2 Then
                                         If IsNumeric(PlayerBreakdown(0)) Then
-                                            PlayerPoints = vote.Substring(0, 5).Trim
+                                            PlayerPoints = PlayerBreakdown(0)
                                         End If
                                         If Not String.IsNullOrWhiteSpace(PlayerBreakdown(1)) Then
                                             If PlayerBreakdown(1).Substring(PlayerBreakdown(1).Count - 1) = "," Then PlayerBreakdown(1) = PlayerBreakdown(1).Substring(0, PlayerBreakdown(1).Count - 1)
@@ -255,6 +257,7 @@ Public Class ConvertVotesMyNetball
                 MessageBox.Show("Team names not selected", "Message")
             End If
         Catch ex As Exception
+            voteString.Clear()
             Controller.LogEvent("ConvertVotesMyNetball - Converting", ex)
             MessageBox.Show("Please ensure the votes are valid." & Environment.NewLine & "Error: " & ex.Message, "An error occurred")
         End Try
@@ -278,12 +281,13 @@ Public Class ConvertVotesMyNetball
                 If fileExists Then
                     Try
                         ' False truncates any existing file instead of appending to it.
-                        Dim streamWriter = New StreamWriter(Controller.Preferences.ProjectFolderVotes & ProjectName & ".csv", False)
+                        Using streamWriter = New StreamWriter(Controller.Preferences.ProjectFolderVotes & ProjectName & ".csv", False)
 
-                        For Each voteLine In voteString
-                            streamWriter.WriteLine(voteLine)
-                        Next
-                        streamWriter.Close()
+                            For Each voteLine In voteString
+                                streamWriter.WriteLine(voteLine)
+                            Next
+                        End Using
+
                         TextBlockConvertResult.Foreground = New SolidColorBrush(Color.FromRgb(22, 106, 3))
                         TextBlockConvertResult.Text = "Votes Converted Successfully" & Environment.NewLine & "This vote file has been copied to your votes folder and can now be used within the program"
                         Controller.LogEvent("ConvertVotesMyNetball - ButtonConvert_Click", "Imported from MyNetball")

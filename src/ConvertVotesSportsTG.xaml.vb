@@ -27,16 +27,17 @@ Public Class ConvertVotesSportsTG
             For Each line As String In tempArray
                 Dim lineArray = Split(line, vbTab)
 
-                ' Only lines longer than six characters are read, such as non-blank data rows. The
-                ' team name is tab field 6, and each distinct name gets one entry.
-                If line.Count > 6 AndAlso Not teamNames.ContainsKey(lineArray(6)) Then
+                ' Only lines longer than six characters with a tab field 6 are read, such as
+                ' non-blank data rows. The team name is that field, and each distinct name gets
+                ' one entry.
+                If line.Count > 6 AndAlso lineArray.Count > 6 AndAlso Not teamNames.ContainsKey(lineArray(6)) Then
 
                     ' A short code is the first three letters of the team name, or four if three
                     ' clash. For example, "Melbourne" gets "Mel" and a later "Melton" gets "Melt".
-                    ' A name shorter than three characters throws here and ends in the Catch
-                    ' below.
-                    If Not teamNames.ContainsValue(lineArray(6).Substring(0, 3)) Then
-                        teamNames.Add(lineArray(6), lineArray(6).Substring(0, 3))
+                    ' A name shorter than three characters is its own code.
+                    If Not teamNames.ContainsValue(Strings.Left(lineArray(6), 3)) Then
+                        teamNames.Add(lineArray(6), Strings.Left(lineArray(6), 3))
+
 
                     ElseIf lineArray(6).Count >= 4 AndAlso Not teamNames.ContainsValue(lineArray(6).Substring(0, 4)) Then
                         teamNames.Add(lineArray(6), lineArray(6).Substring(0, 4))
@@ -107,14 +108,15 @@ Public Class ConvertVotesSportsTG
                     TeamText.ToolTip = kvp.Key
                     TeamText.TextTrimming = TextTrimming.CharacterEllipsis
 
-                    ' Each box is registered in this window's name scope so it can be found again
-                    ' after the dialog closes. Any name from an earlier conversion is removed
-                    ' first, because RegisterName throws on a name already in use.
-                    Dim existingObject = FindName("TextBoxShortTeamCode_" + System.Text.RegularExpressions.Regex.Replace(kvp.Key, "[^a-zA-z0-9]", ""))
+                    ' Each box is registered in this window's name scope under its row number so
+                    ' it can be found again after the dialog closes. Any name from an earlier
+                    ' conversion is removed first, because RegisterName throws on a name already
+                    ' in use.
+                    Dim existingObject = FindName("TextBoxShortTeamCode_" & rowCount)
                     If existingObject IsNot Nothing Then
-                        UnregisterName("TextBoxShortTeamCode_" + System.Text.RegularExpressions.Regex.Replace(kvp.Key, "[^a-zA-z0-9]", ""))
+                        UnregisterName("TextBoxShortTeamCode_" & rowCount)
                     End If
-                    RegisterName("TextBoxShortTeamCode_" + System.Text.RegularExpressions.Regex.Replace(kvp.Key, "[^a-zA-z0-9]", ""), ShortNameTextBox)
+                    RegisterName("TextBoxShortTeamCode_" & rowCount, ShortNameTextBox)
 
                     Grid.SetColumn(TeamText, 0)
                     Grid.SetColumn(ShortNameTextBox, 1)
@@ -152,8 +154,10 @@ Public Class ConvertVotesSportsTG
 
                 'get changes from textboxes
                 Dim shortNamesUpdated As New Dictionary(Of String, String)
+                ' The teams are read in the order their rows were built, so the count so far is
+                ' the current team's row number.
                 For Each kvp As KeyValuePair(Of String, String) In teamNames
-                    shortNamesUpdated.Add(kvp.Key, FindName("TextBoxShortTeamCode_" + System.Text.RegularExpressions.Regex.Replace(kvp.Key, "[^a-zA-z0-9]", "")).Text)
+                    shortNamesUpdated.Add(kvp.Key, FindName("TextBoxShortTeamCode_" & shortNamesUpdated.Count).Text)
                 Next
 
                 ' Edited codes replace the suggestions for every team, so the vote strings below
@@ -166,7 +170,7 @@ Public Class ConvertVotesSportsTG
             'build arraylist for writing each vote
 
             For Each line As String In tempArray
-                If line.Count > 6 Then
+                If line.Count > 6 AndAlso Split(line, vbTab).Count > 6 Then
 
                     Dim lineArray = Split(line, vbTab)
 
@@ -208,10 +212,13 @@ Public Class ConvertVotesSportsTG
             Next
 
             'write the last team (otherwise it doesn't get written)
-            resultVoteStrings.Add(String.Join(",", voteCount.ToArray))
+            If voteCount.Count > 0 Then resultVoteStrings.Add(String.Join(",", voteCount.ToArray))
 
         Catch ex As Exception
+            ' A failed conversion saves nothing, not the groups built before the error.
+            resultVoteStrings.Clear()
             Controller.LogEvent("ConvertVotes - Converting", ex)
+
             MessageBox.Show("Please ensure the votes are valid." & Environment.NewLine & "Error: " & ex.Message, "An error occurred")
         End Try
 

@@ -344,6 +344,7 @@ Partial Public Class Main2
                         TextBoxCurrentProjectFolder.ToolTip = DocumentsFolder
                         Controller.Preferences.ProjectFolder = DocumentsFolder
                         Controller.Preferences.SavePreferences()
+                        WrapPanelVotes.Visibility = Windows.Visibility.Visible
                     Else
                         'Select and create new folder
                         Controller.LogEvent("Main - Initialise", "No Project Folder selected. Documents folders exists but invalid")
@@ -389,10 +390,10 @@ Partial Public Class Main2
                     Controller.Preferences.SavePreferences()
                     Controller.DatabaseCustomSlides.ValidateAndSetupDB()
                     Controller.DatabaseSchedule.ValidateAndSetupDB()
-
+                    WrapPanelVotes.Visibility = Windows.Visibility.Visible
                 End If
-                WrapPanelVotes.Visibility = Windows.Visibility.Visible
             End If
+
         Catch ex As Exception
             Controller.LogEvent("Main - ValidateProjectFolder", ex)
             MessageBox.Show(ex.Message, "Error")
@@ -429,10 +430,11 @@ Partial Public Class Main2
                 xTextBlockDate.Text = Message.Item("MessageDate")
                 xTextBlockMessage.Text = Message.Item("MessageText")
                 xInnerWrapPanel.Children.Add(xTextBlockDate)
-                ' Only messages with a non-blank LinkAddress get a link line. LinkText falls back
-                ' to "Read More".
+                ' Only messages with a non-blank LinkAddress get a link line, and only an absolute
+                ' address becomes its target. LinkText falls back to "Read More".
                 If String.IsNullOrWhiteSpace(Message.Item("LinkAddress")) = False Then
-                    xHyperlink.NavigateUri = New Uri(Message.Item("LinkAddress"))
+                    Dim LinkUri As Uri = Nothing
+                    If Uri.TryCreate(Message.Item("LinkAddress"), UriKind.Absolute, LinkUri) Then xHyperlink.NavigateUri = LinkUri
                     AddHandler xHyperlink.Click, AddressOf Hyperlink_RequestNavigate
                     If String.IsNullOrWhiteSpace(Message.Item("LinkText")) = False Then
                         xHyperlink.Inlines.Add(Message.Item("LinkText"))
@@ -531,7 +533,7 @@ Partial Public Class Main2
 
     Public Function CheckForUpdatesRequest() As Integer
         Try
-            Dim req As HttpWebRequest = CType(HttpWebRequest.Create("http://www.appmaker.example/currentVersion.xml"), HttpWebRequest)
+            Dim req As HttpWebRequest = CType(HttpWebRequest.Create("https://www.appmaker.example/currentVersion.xml"), HttpWebRequest)
             ' Each limit is 5000 ms, so a stalled server ends the check after a few seconds and
             ' leaves it at -1.
             req.Timeout = 5000
@@ -542,7 +544,9 @@ Partial Public Class Main2
             ' With no resolver, external DTDs and entities referenced by the downloaded XML are
             ' not fetched.
             xmlDoc.XmlResolver = Nothing
-            xmlDoc.LoadXml(readStream.ReadToEnd)
+            Using readStream
+                xmlDoc.LoadXml(readStream.ReadToEnd)
+            End Using
             Dim currentVersion As String = My.Application.Info.Version.ToString
             ' If any of the four nodes is missing, SelectSingleNode returns Nothing and reading
             ' InnerText throws. The general catch then records -1, so all four nodes are required.
@@ -920,6 +924,7 @@ Partial Public Class Main2
     ''' check in manual mode.
     ''' </summary>
     Private Sub MenuItemHelpCheckForUpdates_Click(sender As Object, e As RoutedEventArgs) Handles MenuItemHelpCheckForUpdates.Click, BorderUpdateAvailable.MouseLeftButtonUp
+        If bgwCheckForUpdates.IsBusy Then Return
         CheckForUpdatesManuallyRun = True
         bgwCheckForUpdates.RunWorkerAsync()
     End Sub
