@@ -392,8 +392,10 @@ Public Class CustomSlideCreator2
                         For Each ImageElement In ImageElements
                             ' Rows loaded from the database carry the custom slides folder prefix
                             ' (see 165), while files picked in the dialog keep their original
-                            ' path. Only entries without that prefix are treated as new and added.
-                            If ImageElement.IndexOf(Controller.Preferences.ProjectFolderImagesCustomSlides) = -1 Then
+                            ' path. Only entries that match no stored row are treated as new and
+                            ' added, even when picked from inside that folder.
+                            If Not SlideImagesRaw.Exists(Function(Row) Controller.Preferences.ProjectFolderImagesCustomSlides & Row.Item("ImageName") = ImageElement) Then
+
                                 Controller.DatabaseCustomSlides.AddSlideContentImage(CurrentSlideID, ImageElement)
                             End If
                         Next

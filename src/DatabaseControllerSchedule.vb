@@ -189,10 +189,11 @@ Public Class DatabaseControllerSchedule
             Else
                 Return New Dictionary(Of String, String)
             End If
-        Else
+        ElseIf ScheduleItem.Count > 0 Then
             ScheduleItemNew = ScheduleItem.Item(0)
         End If
         Return ScheduleItemNew
+
     End Function
 
     ''' <summary>

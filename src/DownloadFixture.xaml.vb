@@ -245,10 +245,11 @@ Public Class DownloadFixture
 
             For Each dic As Dictionary(Of String, String) In DBResultFixtureTemp
                 ' ListOfRoundsPresent holds Integers, so each Round string is converted to a
-                ' number when it is checked and added.
-                If Not ListOfRoundsPresent.Contains(dic("Round")) Then
+                ' number when it is checked and added. Rows with a non-numeric Round are left out.
+
+                If IsNumeric(dic("Round")) AndAlso Not ListOfRoundsPresent.Contains(dic("Round")) Then
                     ListOfRoundsPresent.Add(dic("Round"))
-                    If dic("Round") > HighestRoundNumber And IsNumeric(dic("Round")) Then
+                    If dic("Round") > HighestRoundNumber Then
                         HighestRoundNumber = dic("Round")
                     End If
                 End If
@@ -456,10 +457,12 @@ Public Class DownloadFixture
 
                     'if fixture contains details --- create or open files.
                     If Not String.IsNullOrWhiteSpace(CSVContent) Then
-                        Dim CanWrite As Boolean = True
-                        ' The division name is used as the file name. ProjectFolderVotes is joined
-                        ' to it directly, so it must end with a path separator.
-                        If IO.File.Exists(Controller.Preferences.ProjectFolderVotes & Division & ".csv") Then
+                        ' The division name is used as the file name, and a name that is not a
+                        ' valid file name is skipped. ProjectFolderVotes is joined to it directly,
+                        ' so it must end with a path separator.
+                        Dim CanWrite As Boolean = Controller.IsValidFileName(Division)
+                        If CanWrite AndAlso IO.File.Exists(Controller.Preferences.ProjectFolderVotes & Division & ".csv") Then
+
                             'vote file already exists - ask whether to overwrite it or skip it
                             CanWrite = False
                             If (MessageBox.Show("A vote file with the name '" & Division & "' already exists." & Environment.NewLine _

@@ -183,6 +183,7 @@ Public Class EditFixture
             If MatchNameBeingEdited Then Exit Sub
 
             UnsavedEdits = True
+            MatchNameBeingEdited = True
             ' A round past TotalRounds has no block in FullVotes yet, so its first match is
             ' appended at the end.
             If CurrentRound <= TotalRounds Then ' Insert, not Add
@@ -212,9 +213,10 @@ Public Class EditFixture
 
     Private Sub TextBoxMatchName_LostFocus(sender As Object, e As EventArgs)
         Try
-            ' A blank name is not stored and the box stays open for editing. MatchNameBeingEdited
-            ' stays set, so the other row buttons remain blocked.
-            If String.IsNullOrWhiteSpace(sender.Text()) Then Exit Sub
+            ' A blank name, or one with a comma that would split its CSV line, is not stored and
+            ' the box stays open for editing. MatchNameBeingEdited stays set, so the other row
+            ' buttons remain blocked.
+            If String.IsNullOrWhiteSpace(sender.Text()) OrElse sender.Text().Contains(",") Then Exit Sub
 
             sender.Select(0, 0)
             FullVotes(Votes.GetFullVotesMatchIDCustomFullVotes(CurrentRound, sender.Name.Substring(16), FullVotes.ToArray))(1) = sender.Text()
@@ -238,7 +240,7 @@ Public Class EditFixture
             ' Enter, Tab and Escape all commit the typed name. Escape does not restore the old
             ' one.
             If e.Key <> Key.Enter And e.Key <> Key.Tab And e.Key <> Key.Escape Then Exit Sub
-            If String.IsNullOrWhiteSpace(sender.Text()) Then Exit Sub
+            If String.IsNullOrWhiteSpace(sender.Text()) OrElse sender.Text().Contains(",") Then Exit Sub
             sender.Select(0, 0)
             FullVotes(Votes.GetFullVotesMatchIDCustomFullVotes(CurrentRound, sender.Name.Substring(16), FullVotes.ToArray))(1) = sender.Text()
 
@@ -406,18 +408,20 @@ Public Class EditFixture
     End Sub
 
     Private Sub SaveVotes()
+        ' With no votes loaded there is nothing to write, and the file is left as it is.
+        If FullVotes Is Nothing Then Exit Sub
         Dim CurrentFolderPath As String = Controller.Preferences.ProjectFolderVotes & Division & ".csv"
-        ' Opening the writer overwrites the whole file. The call sits outside the Try, so a
-        ' failure to open reaches the caller.
-        Dim NewStreamWriter As New StreamWriter(CurrentFolderPath)
+        ' Opening the writer overwrites the whole file. A failure to open is caught below.
+        Dim NewStreamWriter As StreamWriter = Nothing
         'Try to write to file
         Try
+            NewStreamWriter = New StreamWriter(CurrentFolderPath)
             For Each FullVote As String() In FullVotes
                 ' Entries with blank names, such as an added match that was never named, are
                 ' dropped from the file.
                 If String.IsNullOrWhiteSpace(FullVote(1)) Then Continue For
-                ' Fields are joined as they are, with no quoting, so a comma inside a match name
-                ' adds a field to that line.
+                ' Fields are joined as they are, with no quoting. Match names with a comma are
+                ' refused when typed, as a comma would add a field to that line.
                 NewStreamWriter.WriteLine(String.Join(",", FullVote))
             Next
             ' Clearing the flag before the window closes stops the Closing prompt from asking
@@ -425,7 +429,7 @@ Public Class EditFixture
             UnsavedEdits = False
             NewStreamWriter.Close()
         Catch ex As Exception
-            NewStreamWriter.Close()
+            If NewStreamWriter IsNot Nothing Then NewStreamWriter.Close()
             Controller.LogEvent("EditFixture - SaveVotes", ex)
             MessageBox.Show("Error: " & ex.Message, "Error")
         End Try
@@ -453,6 +457,8 @@ Public Class EditFixture
     Private Sub ButtonAddRound_Click(sender As Object, e As RoutedEventArgs) Handles ButtonAddRound.Click
         If MessageBox.Show("Create Round " & TotalRounds + 1 & "?", "Confirm", MessageBoxButton.YesNo) = Windows.MessageBoxResult.Yes Then
             FullVotes.Add({(TotalRounds + 1).ToString, "Match Name"})
+            UnsavedEdits = True
+
             UpdateRoundComboBox()
             ' Setting the selection raises SelectionChanged, which rebuilds the grid. That is how
             ' the text box for row 0 exists for FindName below.

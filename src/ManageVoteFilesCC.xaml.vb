@@ -186,7 +186,9 @@ Public Class ManageVoteFilesCC
                 If Controller.IsValidFileName(strInput) Then
                     Dim CanCreateFile As Boolean = False
 
-                    If File.Exists(Controller.Preferences.ProjectFolderVotes & strInput & ".csv") Then
+                    ' The selected file's own name, in any letter case, is not another file to
+                    ' overwrite.
+                    If Not String.Equals(strInput, SelectedDivision, StringComparison.OrdinalIgnoreCase) AndAlso File.Exists(Controller.Preferences.ProjectFolderVotes & strInput & ".csv") Then
                         If MessageBox.Show("A Votes file with this name already exists." & Environment.NewLine & "Would you like to overwrite this file?", "File Exists", MessageBoxButton.YesNo) = MessageBoxResult.Yes Then
                             ' File.Move will not replace an existing file, so the confirmed target
                             ' is deleted before the move.
@@ -333,6 +335,7 @@ Public Class ManageVoteFilesCC
                     Dim DivisionArray As String() = InputTextBox.Text.Split(Environment.NewLine)
                     Dim AlreadyExistsText As String = ""
                     Dim CanCreate As Boolean = True
+                    Dim HasInvalidName As Boolean = False
                     For Each Division As String In DivisionArray
                         If Not String.IsNullOrWhiteSpace(Division) Then
                             If File.Exists(Controller.Preferences.ProjectFolderVotes & Division.Trim & ".csv") Then
@@ -341,16 +344,18 @@ Public Class ManageVoteFilesCC
                             End If
                             If Not Controller.IsValidFileName(Division.Trim) Then
                                 CanCreate = False
+                                HasInvalidName = True
                                 Controller.LogEvent("ManageVoteFiles - Duplicate", "Invalid Filename '" & Division.Trim & "'")
                                 MessageBox.Show(Division.Trim & " contains invalid characters and was not created." & Environment.NewLine)
                             End If
                         End If
                     Next
-                    ' All or nothing: if any target already exists and the user declines, no file
-                    ' is copied, including the names that were free.
+                    ' All or nothing: if any target already exists and the user declines, or any
+                    ' name is invalid, no file is copied, including the names that were free.
                     If AlreadyExistsText <> "" Then
                         If MessageBox.Show("The following divisions already exist:" & Environment.NewLine & AlreadyExistsText & Environment.NewLine & Environment.NewLine & "Would you like to overwrite these files?", "Overwrite Files?", MessageBoxButton.YesNo) = MessageBoxResult.Yes Then
-                            CanCreate = True
+                            CanCreate = Not HasInvalidName
+
                         Else
                             MessageBox.Show("No files have been created or modified")
                         End If
