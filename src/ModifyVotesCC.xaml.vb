@@ -22,6 +22,10 @@ Public Class ModifyVotesCC
     ''' Stays -1 until a vote card is opened; SaveVotes uses it as the row to replace.
     ''' </summary>
     Dim CurrentFullVotesMatchIDEditing As Integer = -1
+    ''' <summary>
+    ''' Player rows on the open vote card; SaveVotes reads back this many.
+    ''' </summary>
+    Dim NumberOfRows As Integer = 22
     Sub New()
         Try
             InitializeComponent()
@@ -163,6 +167,11 @@ Public Class ModifyVotesCC
         ' SaveVotes receives this button as sender and closes the window that contains it.
         AddHandler ButtonSave.Click, AddressOf SaveVotes
         GridHeadings.Children.Add(ButtonSave)
+        ' Cancel closes the card without saving. The two buttons share row 3, one at each side.
+        ButtonSave.HorizontalAlignment = HorizontalAlignment.Left
+        ButtonCancel.HorizontalAlignment = HorizontalAlignment.Right
+        AddHandler ButtonCancel.Click, Sub(s, args) System.Windows.Window.GetWindow(s).Close()
+        GridHeadings.Children.Add(ButtonCancel)
 
 
         'Add Entry for Each Player
@@ -175,8 +184,8 @@ Public Class ModifyVotesCC
         GridPlayers.ColumnDefinitions.Add(New ColumnDefinition())
         GridPlayers.ColumnDefinitions(1).Width = New GridLength(35)
         Dim AllPlayers As List(Of String) = Votes.GetAllPlayersWithVotes
-        ' SaveVotes reads back rows 0 to 21, the same count as this minimum.
-        Dim NumberOfRows As Integer = 22
+        ' SaveVotes reads back the same number of rows, at least 22.
+        NumberOfRows = 22
 
         'Max number of players (at least 22)
         If MatchVotes.Count > NumberOfRows Then
@@ -252,7 +261,7 @@ Public Class ModifyVotesCC
                 Dim InvalidCharactersFound As Boolean = False
                 ' Rows are written joined by commas with no quoting, so a comma inside a name or
                 ' score would split it into extra fields and shift every later pair on that row.
-                For i = 0 To 21
+                For i = 0 To NumberOfRows - 1
                     If FindName("ComboBoxPlayerName" & i).Text.Contains(",") Or FindName("TextBoxPlayerScore" & i).Text.Contains(",") Then
                         InvalidCharactersFound = True
                     End If
@@ -266,7 +275,7 @@ Public Class ModifyVotesCC
                     ' Name and score pairs follow from field 2.
                     line.Add(StringArray(CurrentFullVotesMatchIDEditing)(0))
                     line.Add(StringArray(CurrentFullVotesMatchIDEditing)(1))
-                    For i = 0 To 21
+                    For i = 0 To NumberOfRows - 1
                         ' A row with an empty name or a non-numeric score is dropped, so clearing
                         ' a name removes that vote from the match.
                         If Not (FindName("ComboBoxPlayerName" & i).Text = "") And IsNumeric(FindName("TextBoxPlayerScore" & i).Text) Then
@@ -325,10 +334,11 @@ Public Class ModifyVotesCC
         End If
     End Sub
     ''' <summary>
-    ''' Fires on any loss of focus, not only after an edit, and rewrites the file with the current
-    ''' text each time.
+    ''' Fires on any loss of focus, and rewrites the file with the current text only while a name
+    ''' is open for editing.
     ''' </summary>
     Private Sub TextBlockMatchName_LostFocus(sender As Object, e As EventArgs)
+        If Not MatchNameBeingEdited Then Exit Sub
         sender.Select(0, 0)
 
         Dim AllVotes As Array = Votes.GetAllVotes
@@ -350,6 +360,7 @@ Public Class ModifyVotesCC
         MatchNameBeingEdited = False
     End Sub
     Private Sub TextBlockMatchName_KeyDown(sender As Object, e As KeyEventArgs)
+        If Not MatchNameBeingEdited Then Exit Sub
         ' Enter and Return are the same key in WPF. Escape also keeps the typed name; no previous
         ' name is restored.
         If e.Key = Key.Enter Or e.Key = Key.Return Or e.Key = Key.Tab Or e.Key = Key.Escape Then
@@ -383,8 +394,10 @@ Public Class ModifyVotesCC
         If Controller.Preferences.ModifyVotesShowLeaderboard = True Then UpdateLeaderboard()
 
         GridVoteEntry.Children.Clear()
+        GridVoteEntry.RowDefinitions.Clear()
 
         If ComboBoxRoundList.SelectedIndex >= 0 And ComboBoxDivisionList.SelectedIndex >= 0 Then
+
             Dim i As Integer = 0
 
             ' The order of this dictionary sets the index i that the Insert/Edit and match name
@@ -899,6 +912,7 @@ Public Class ModifyVotesCC
                                 file.Close()
                                 Controller.LogEvent("ModifyVotes - UpdatePlayerName. Writing.", ex)
                                 MessageBox.Show("Error: " & ex.Message, "Error")
+                                Exit Sub
                             End Try
 
                             ' Reloads the file so the player list below reflects the rename.
