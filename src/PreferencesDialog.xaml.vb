@@ -415,10 +415,11 @@ Partial Public Class PreferencesDialog
         Dim colour As String
 
         cd.FullOpen = True
-        ' Seeds the dialog with the current text so it opens on the colour already chosen.
-        cd.Color = System.Drawing.ColorTranslator.FromHtml(TextBoxBackgroundColour1.Text)
+        ' Seeds the dialog with the current text so it opens on the colour already chosen. Text
+        ' that is not a valid "#RRGGBB" leaves the dialog's default colour, black.
+        If Regex.IsMatch(TextBoxBackgroundColour1.Text, "#[0-9a-fA-F]{6}") And TextBoxBackgroundColour1.Text.Length = 7 Then cd.Color = System.Drawing.ColorTranslator.FromHtml(TextBoxBackgroundColour1.Text)
         ' The ShowDialog result is not checked. On cancel, cd.Color still holds the colour seeded
-        ' above, so the text box is rewritten with the same colour.
+        ' above, so the text box is rewritten with that colour.
         cd.ShowDialog()
         ' ToArgb gives the colour as eight hex digits AARRGGBB. Substring(2) drops the alpha pair,
         ' so opaque red becomes FFFF0000 and then "#FF0000". This relies on alpha being FF, which
@@ -434,8 +435,9 @@ Partial Public Class PreferencesDialog
         Dim Colour As String
 
         cd.FullOpen = True
-        ' Seeds the dialog from the second colour box.
-        cd.Color = System.Drawing.ColorTranslator.FromHtml(TextBoxBackgroundColour2.Text)
+        ' Seeds the dialog from the second colour box, under the same rule as the first.
+        If Regex.IsMatch(TextBoxBackgroundColour2.Text, "#[0-9a-fA-F]{6}") And TextBoxBackgroundColour2.Text.Length = 7 Then cd.Color = System.Drawing.ColorTranslator.FromHtml(TextBoxBackgroundColour2.Text)
+
         cd.ShowDialog()
         ' Same conversion as the first picker: eight hex digits AARRGGBB, with the alpha pair
         ' dropped to leave "#RRGGBB".

@@ -1397,13 +1397,15 @@ Public Class PresentationImages
 
                         If ImagesBigger = False And AlreadyExists = False Then
                             ' Each file is decoded and saved again through System.Drawing instead
-                            ' of copied, so the stored file is re-encoded. Image.FromFile keeps
-                            ' the source file open until Dispose.
+                            ' of copied, so the stored file is re-encoded. It is decoded from a
+                            ' copy in memory, so the source file is never held open, even when it
+                            ' is the file being overwritten.
                             For Each strSelectedfiles As String In OpenFileDialogImages.FileNames
                                 'Set Rotation Flag as no rotation
                                 Dim ImageRotation As System.Drawing.RotateFlipType = System.Drawing.RotateFlipType.RotateNoneFlipNone
                                 ' Setup a bitmap to process the file
-                                Dim pic As System.Drawing.Bitmap = System.Drawing.Image.FromFile(strSelectedfiles)
+                                Dim pic As System.Drawing.Bitmap = System.Drawing.Image.FromStream(New MemoryStream(File.ReadAllBytes(strSelectedfiles)))
+
                                 'create a collection to hold EXIF values
                                 Dim pPis() As PropertyItem = pic.PropertyItems
                                 ' Create a boolean property for when EXIF exists
