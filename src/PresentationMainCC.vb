@@ -216,8 +216,8 @@ Public Class PresentationMainCC
                     Else
                         Controller.LogEvent("PresentationMain - Begin Presentation", "Votes not valid")
                         TextBlockVoteFileInvalid.Visibility = Windows.Visibility.Visible
-                        ' Only a later vote file selection that validates sets the button enabled
-                        ' again.
+                        ' Only a later vote file selection that validates, or a switch to a slide
+                        ' group or schedule, sets the button enabled again.
                         ButtonStartPresentation.IsEnabled = False
                     End If
                 Else
@@ -354,14 +354,17 @@ Public Class PresentationMainCC
     End Sub
 
     Private Sub ShowSecondScreenMessage()
-        ' The tick handler hides the second screen notice 5000 ms after it appears.
+        ' The tick handler hides the second screen notice 5000 ms after it appears, and stops the
+        ' timer. The handler is attached once, however often a presentation starts.
         TimerSecondScreenMessage.Interval = TimeSpan.FromMilliseconds(5000)
+        RemoveHandler TimerSecondScreenMessage.Tick, AddressOf HideSecondScreenMessage
         AddHandler TimerSecondScreenMessage.Tick, AddressOf HideSecondScreenMessage
         TextBlockSecondScreenMessage.Visibility = Windows.Visibility.Visible
         TimerSecondScreenMessage.Start()
     End Sub
 
     Private Sub HideSecondScreenMessage()
+        TimerSecondScreenMessage.Stop()
         TextBlockSecondScreenMessage.Visibility = Windows.Visibility.Hidden
     End Sub
 
@@ -518,6 +521,8 @@ Public Class PresentationMainCC
         TextBoxStartRound.Text = ""
         ' The round is not read for slide groups, which always start at round 1.
         TextBoxStartRound.IsEnabled = False
+        ' An invalid vote file may have disabled the shared start button.
+        ButtonStartPresentation.IsEnabled = True
     End Sub
 
     Private Sub HyperlinkSelectPresentationSchedule_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles HyperlinkSelectPresentationSchedule.Click
@@ -533,5 +538,7 @@ Public Class PresentationMainCC
         TextBoxPresentationTitle.IsEnabled = False
         TextBoxStartRound.Text = ""
         TextBoxStartRound.IsEnabled = False
+        ButtonStartPresentation.IsEnabled = True
     End Sub
 End Class
+

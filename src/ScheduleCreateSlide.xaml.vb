@@ -93,8 +93,8 @@ Public Class ScheduleItemCreator
         Dim Item As New ComboBoxItem
         Item.Content = "Default"
         ComboBoxImageGroupBackground.Items.Add(Item)
-        ' GetDirectories throws if the preferences folder does not exist.
-        For Each path As String In System.IO.Directory.GetDirectories(Controller.Preferences.ProjectFolderImagesBackground)
+        ' A folder that does not exist yet adds no groups.
+        For Each path As String In If(Directory.Exists(Controller.Preferences.ProjectFolderImagesBackground), Directory.GetDirectories(Controller.Preferences.ProjectFolderImagesBackground), New String() {})
             Item = New ComboBoxItem
             Item.Content = System.IO.Path.GetFileName(path)
             ComboBoxImageGroupBackground.Items.Add(Item)
@@ -110,7 +110,7 @@ Public Class ScheduleItemCreator
         Item = New ComboBoxItem
         Item.Content = "Default"
         ComboBoxImageGroupSponsor.Items.Add(Item)
-        For Each path As String In System.IO.Directory.GetDirectories(Controller.Preferences.ProjectFolderImagesSponsor)
+        For Each path As String In If(Directory.Exists(Controller.Preferences.ProjectFolderImagesSponsor), Directory.GetDirectories(Controller.Preferences.ProjectFolderImagesSponsor), New String() {})
             Item = New ComboBoxItem
             Item.Content = System.IO.Path.GetFileName(path)
             ComboBoxImageGroupSponsor.Items.Add(Item)
@@ -127,7 +127,7 @@ Public Class ScheduleItemCreator
         Item = New ComboBoxItem
         Item.Content = "Default"
         ComboBoxImageGroupPlayer.Items.Add(Item)
-        For Each path As String In System.IO.Directory.GetDirectories(Controller.Preferences.ProjectFolderImagesPlayer)
+        For Each path As String In If(Directory.Exists(Controller.Preferences.ProjectFolderImagesPlayer), Directory.GetDirectories(Controller.Preferences.ProjectFolderImagesPlayer), New String() {})
             Item = New ComboBoxItem
             Item.Content = System.IO.Path.GetFileName(path)
             ComboBoxImageGroupPlayer.Items.Add(Item)

@@ -48,7 +48,7 @@ Partial Public Class SendDataToSupport
     ''' <summary>
     ''' Creates zipfile for support contact - AppData, preferences, votes, project structure
     ''' </summary>
-    ''' <returns>Zip file location; false if an error occured</returns>
+    ''' <returns>Zip file location; an empty string if an error occured</returns>
     ''' <remarks></remarks>
     Function CreateZip() As String
 
@@ -61,10 +61,12 @@ Partial Public Class SendDataToSupport
             End If
 
             ' Create Support-specific folder
-            TempPath = TempPath & "PelveTec\" & "Support Data - " & FromName & " - " & Now.ToString("yyyy-MM-dd hhmmss")
-            ' The folder name carries FromName and a time to the second, so separate submissions
-            ' get separate folders. Characters not allowed in paths make this throw.
+            TempPath = TempPath & "PelveTec\" & "Support Data - " & FromName & " - " & Now.ToString("yyyy-MM-dd HHmmss")
+            ' The folder name carries FromName and a 24-hour time to the second, so separate
+            ' submissions get separate folders. Characters not allowed in paths make this throw.
             Directory.CreateDirectory(TempPath)
+            ' Recorded at once, so DeleteTempFiles removes the folder even if a later step fails.
+            TempFolderLocation = TempPath
 
             ' Copy data in folder
             Microsoft.VisualBasic.FileIO.FileSystem.CopyDirectory(Controller.Preferences.ProjectFolderVotes, TempPath & "\Votes")
@@ -88,14 +90,13 @@ Partial Public Class SendDataToSupport
             ' The zip is written beside the folder rather than inside it, so it does not include
             ' itself.
             TempZipLocation = TempPath & ".zip"
-            TempFolderLocation = TempPath
 
             Return TempZipLocation
 
         Catch ex As Exception
             Controller.LogEvent("SendDataToSupport - CreateZip", ex.Message)
             MessageBox.Show("Error: " & ex.Message, "Error")
-            Return False
+            Return ""
         End Try
 
     End Function
@@ -252,17 +253,24 @@ Partial Public Class SendDataToSupport
                 SaveDialog.Filter = "Zip File (Compressed)|*.zip"
                 SaveDialog.Title = "Select where to save support data"
                 ' ShowDialog returns Nothing or False on cancel, and neither passes the check
-                ' below.
-                Dim Result? As Boolean = SaveDialog.ShowDialog
+                ' below. The dialog needs the UI thread, so it is shown through the dispatcher.
+                Dim Result? As Boolean = Dispatcher.Invoke(Function() SaveDialog.ShowDialog())
 
                 ' Copy selected file to selected location
                 If Result = True Then
                     If File.Exists(ZipLocation) Then
                         ' Overwriting is allowed because the save dialog has already asked before
-                        ' an existing file is chosen.
-                        File.Copy(ZipLocation, SaveDialog.FileName, True)
-                        Controller.LogEvent("SendDataToSupport - DoWork", "Support data saved to computer for user")
-                        MessageBox.Show("Support Data saved to '" & SaveDialog.FileName & "'" & Environment.NewLine & Environment.NewLine & "Please manually email this file to support@helpdesk.example", "Support data saved")
+                        ' an existing file is chosen. A failed copy is reported, and the temporary
+                        ' files are still deleted below.
+                        Try
+                            File.Copy(ZipLocation, SaveDialog.FileName, True)
+                            Controller.LogEvent("SendDataToSupport - DoWork", "Support data saved to computer for user")
+                            MessageBox.Show("Support Data saved to '" & SaveDialog.FileName & "'" & Environment.NewLine & Environment.NewLine & "Please manually email this file to support@helpdesk.example", "Support data saved")
+                        Catch ex As Exception
+                            Controller.LogEvent("SendDataToSupport - DoWork", ex)
+                            MessageBox.Show("Support data could not be saved." & Environment.NewLine & ex.Message, "Error")
+                        End Try
+
                     Else
                         Controller.LogEvent("SendDataToSupport - bgworker_DoWork", "Support Data not found/created")
                         MessageBox.Show("Support data could not be found", "Error")
