@@ -69,8 +69,9 @@ Public Class VoteClass
                     PlayerNumber += 1
                     ' Trailing commas are stripped first. Each would otherwise split into an empty
                     ' field and change the even field count checked below.
-                    Do While Not String.IsNullOrWhiteSpace(Record) AndAlso Record.Trim(" "c).Substring(Record.Count() - 1) = ","
-                        Record = Record.Trim(" "c).Substring(0, Record.Count() - 1)
+                    Do While Not String.IsNullOrWhiteSpace(Record) AndAlso Record.Trim(" "c).EndsWith(",")
+                        Record = Record.Trim(" "c)
+                        Record = Record.Substring(0, Record.Count() - 1)
                     Loop
 
                     If Not String.IsNullOrWhiteSpace(Record) Then
@@ -99,6 +100,9 @@ Public Class VoteClass
                                 ' at i+1 and i+2. For "1,Match A,P1,3,P2,2" there are 6 fields, so
                                 ' i runs 1 and 3, reading P1/3 and then P2/2.
                                 For i = 1 To Data.Length - 2
+                                    ' Any pair with text is checked. A line whose pairs are all
+                                    ' blank reports no error.
+                                    If Data(i + 1).Trim <> "" Or Data(i + 2).Trim <> "" Then IsValidVote = True
                                     If Data(i + 1) = "" Then
                                         VoteErrorMessage &= "Line " & PlayerNumber & ": " & i & " Vote Not Entered" & Environment.NewLine
                                     ElseIf Not IsNumeric(Data(i + 2)) Then
@@ -310,7 +314,7 @@ Public Class VoteClass
             Dim LocalVoteTable As New ArrayList
             If VoteRecord(0) = Round Then
                 LocalVoteTable.Add(VoteRecord(1))
-                For i = 1 To VotesOutputted.Count - 2
+                For i = 1 To VoteRecord.Length - 2
                     LocalVoteTable.Add(VoteRecord(i + 1))
                 Next
                 VotesOutputted.Add(LocalVoteTable.ToArray())
@@ -433,17 +437,20 @@ Public Class VoteClass
     End Function
 
     ''' <summary>
-    ''' Counts custom slides in every position plus one per vote record, empty-vote matches
-    ''' included. A round found in records but not in the name list is added with its record count.
+    ''' Counts one per vote record, empty-vote matches included, plus, when IncludeCustomSlides is
+    ''' set, custom slides in every position. A round found in records but not in the name list is
+    ''' added with its record count.
     ''' </summary>
     Public Function GetMatchesInAllRounds(ByVal IncludeCustomSlides As Boolean) As Dictionary(Of String, Integer)
         Dim Matches As New Dictionary(Of String, Integer)
         For Each Round As String In GetRoundNameList()
             Matches.Add(Round, 0)
-            Matches(Round) += Controller.DatabaseCustomSlides.GetCustomSlidesByVoteFileAndRoundPosition("Global", Round, 0, True).Count
-            Matches(Round) += Controller.DatabaseCustomSlides.GetCustomSlidesByVoteFileAndRoundPosition("Global", Round, 1, True).Count
-            Matches(Round) += Controller.DatabaseCustomSlides.GetCustomSlidesByVoteFileAndRoundPosition(VoteFileName, Round, 0, True).Count
-            Matches(Round) += Controller.DatabaseCustomSlides.GetCustomSlidesByVoteFileAndRoundPosition(VoteFileName, Round, 1, True).Count
+            If IncludeCustomSlides Then
+                Matches(Round) += Controller.DatabaseCustomSlides.GetCustomSlidesByVoteFileAndRoundPosition("Global", Round, 0, True).Count
+                Matches(Round) += Controller.DatabaseCustomSlides.GetCustomSlidesByVoteFileAndRoundPosition("Global", Round, 1, True).Count
+                Matches(Round) += Controller.DatabaseCustomSlides.GetCustomSlidesByVoteFileAndRoundPosition(VoteFileName, Round, 0, True).Count
+                Matches(Round) += Controller.DatabaseCustomSlides.GetCustomSlidesByVoteFileAndRoundPosition(VoteFileName, Round, 1, True).Count
+            End If
         Next
         For Each VoteRecord In FullVotes
             If Matches.ContainsKey(VoteRecord(0)) Then
@@ -837,22 +844,25 @@ Public Class VoteClass
                     For Each Player In SingleMatch.Value
                         If PlayerIndex <= MaxPlayers Then
                             SingleSplitMatch.Add(Player.Key)
-                            SingleSplitMatch.Add(Player.Value)
+                            SingleSplitMatch.Add(CStr(Player.Value))
                         Else
                             ' The overflowing player starts the next chunk, so PlayerIndex is
                             ' reset to 1 and then raised to 2 below, which counts that player.
                             SplitMatchIndex += 1
-                            Converted.Add(SingleSplitMatch.ToArray)
+                            Converted.Add(SingleSplitMatch.ToArray(GetType(String)))
                             SingleSplitMatch = New ArrayList
                             SingleSplitMatch.Add(Round.ToString())
                             SingleSplitMatch.Add(SingleMatch.Key + " " + CStr(SplitMatchIndex + 1))
                             SingleSplitMatch.Add(Player.Key)
-                            SingleSplitMatch.Add(Player.Value)
+                            SingleSplitMatch.Add(CStr(Player.Value))
                             PlayerIndex = 1
                         End If
                         PlayerIndex += 1
                     Next
-                    Converted.Add(SingleSplitMatch.ToArray)
+                    ' Records are kept as String arrays, the type every reader of FullVotes casts
+                    ' them to.
+                    Converted.Add(SingleSplitMatch.ToArray(GetType(String)))
+
                 Next
             Next
             FullVotes = Converted.ToArray()
