@@ -389,7 +389,7 @@ Partial Public Class VoteCount
                 ' A KNOWN ROUND WITH AT LEAST ONE MATCH OPENS AT ITS FIRST MATCH. PREVIOUS MATCH
                 ' IS THEREFORE DISABLED, AND THE ROUND BUTTONS ARE DISABLED AT EITHER END OF THE
                 ' ROUNDS.
-                If RoundNames.Contains(sender.Text) And AllVotesByRound(sender.Text).Count > 0 Then
+                If RoundNames.Contains(sender.Text) AndAlso AllVotesByRound(sender.Text).Count > 0 Then
                     Dim NewNumber As Integer = sender.Text
                     CurrentRound = NewNumber
                     CurrentMatch = 0
@@ -527,7 +527,8 @@ Partial Public Class VoteCount
                         ' BOX IS MADE UNFOCUSABLE SO LATER KEYS ARE NOT TYPED INTO IT.
                         TextBoxRound.Focusable = False
                         ButtonContinuePresentation.Focus()
-                        ButtonContinuePresentation.RaiseEvent(New RoutedEventArgs(Primitives.ButtonBase.ClickEvent))
+                        If ButtonContinuePresentation.IsEnabled = True Then ButtonContinuePresentation.RaiseEvent(New RoutedEventArgs(Primitives.ButtonBase.ClickEvent))
+
                     End If
                 End If
 

@@ -18,9 +18,9 @@ Partial Public Class VoteCount
 
         Try
 
-            ' This one-time block runs only while CurrentlyInitialised is False. The AddHandler
-            ' calls in it attach another handler each time they run, so running it twice would
-            ' make each timer tick call its handler twice.
+            ' This one-time block runs only while CurrentlyInitialised is False. Each AddHandler
+            ' in it is preceded by RemoveHandler, so running it again after a failed call does
+            ' not make a timer tick call its handler twice.
             If Not CurrentlyInitialised Then
 
                 Title = Schedule(ScheduleIndex).Item("PresentationTitle") & " Presentation"
@@ -45,15 +45,20 @@ Partial Public Class VoteCount
                 End If
 
                 Timer.Interval = TimeSpan.FromMilliseconds(1000)
+                RemoveHandler Timer.Tick, AddressOf OnTimedEvent
                 AddHandler Timer.Tick, AddressOf OnTimedEvent
                 TimerHideCursor.Interval = TimeSpan.FromMilliseconds(1000)
+                RemoveHandler TimerHideCursor.Tick, AddressOf OnTimedEventHideCursor
                 AddHandler TimerHideCursor.Tick, AddressOf OnTimedEventHideCursor
                 TimerDisableKeyPress.Interval = TimeSpan.FromMilliseconds(200)
+                RemoveHandler TimerDisableKeyPress.Tick, AddressOf OnTimedEventDisableKeyPress
                 AddHandler TimerDisableKeyPress.Tick, AddressOf OnTimedEventDisableKeyPress
                 TimerPauseOnFinalResults.Interval = TimeSpan.FromMilliseconds(1000)
+                RemoveHandler TimerPauseOnFinalResults.Tick, AddressOf OnTimedEventPauseOnFinalResults
                 AddHandler TimerPauseOnFinalResults.Tick, AddressOf OnTimedEventPauseOnFinalResults
                 ' Only a handler is attached to TimerAutoRun here; this method sets no interval
                 ' for it.
+                RemoveHandler TimerAutoRun.Tick, AddressOf OnTimedEventAutoRun
                 AddHandler TimerAutoRun.Tick, AddressOf OnTimedEventAutoRun
 
                 ' With a gradient, the leaderboard runs end to start, the reverse of the header
@@ -259,13 +264,16 @@ Partial Public Class VoteCount
                     End If
                 End If
 
-                ' Only mismatched display and reveal orders set this to False. Matching orders
-                ' leave RevealFromTop at its existing value; it is never set to True here.
+                ' Mismatched display and reveal orders set this to False, and matching orders set
+                ' it back to True.
                 If Controller.Preferences().DisplayOrder = "Asc" And Controller.Preferences().RevealOrder = "Desc" Then
                     RevealFromTop = False
                 ElseIf Controller.Preferences().DisplayOrder = "Desc" And Controller.Preferences().RevealOrder = "Asc" Then
                     RevealFromTop = False
+                Else
+                    RevealFromTop = True
                 End If
+
 
                 'pick highest vote count
                 For Each row As Array In Votes.GetAllVotes()
@@ -510,24 +518,35 @@ Partial Public Class VoteCount
                     InitialiseLogoImages()
 
                     ' Leaderboard pictures are hidden when there are no player images or the
-                    ' preference is off. They are never made visible again here.
+                    ' preference is off, and shown otherwise.
                     If PlayerImageList.Count = 0 Or Not Controller.Preferences().PlayerImagesLeaderboards Then
                         ImageLeaderboardPlayerPicture1.Visibility = Visibility.Hidden
                         ImageLeaderboardPlayerPicture2.Visibility = Visibility.Hidden
                         ImageLeaderboardPlayerPicture3.Visibility = Visibility.Hidden
                         ImageLeaderboardPlayerPicture4.Visibility = Visibility.Hidden
                         ImageLeaderboardPlayerPicture5.Visibility = Visibility.Hidden
+                    Else
+                        ImageLeaderboardPlayerPicture1.Visibility = Visibility.Visible
+                        ImageLeaderboardPlayerPicture2.Visibility = Visibility.Visible
+                        ImageLeaderboardPlayerPicture3.Visibility = Visibility.Visible
+                        ImageLeaderboardPlayerPicture4.Visibility = Visibility.Visible
+                        ImageLeaderboardPlayerPicture5.Visibility = Visibility.Visible
                     End If
 
                     TextBoxRound.Text = CurrentRound
 
                     ' With one round or none there is nowhere to move forward to, so the forward
-                    ' controls and round entry are disabled.
+                    ' controls and round entry are disabled. With more rounds they are enabled.
                     If Votes.GetTotalRounds() <= 1 Then
                         ButtonNextMatch.IsEnabled = False
                         ButtonNextRound.IsEnabled = False
                         TextBoxRound.IsEnabled = False
+                    Else
+                        ButtonNextMatch.IsEnabled = True
+                        ButtonNextRound.IsEnabled = True
+                        TextBoxRound.IsEnabled = True
                     End If
+
 
                     ' At round 1 there is no earlier round to go back to.
                     If CurrentRound <= 1 Then
