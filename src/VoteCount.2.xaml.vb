@@ -263,6 +263,7 @@ Partial Public Class VoteCount
                                     Me.TextBlockContinuePresentationText.Text = "Continue" & Environment.NewLine & "(Next Vote)"
                                     Me.ButtonNextRound.RaiseEvent(New RoutedEventArgs(Button.ClickEvent))
                                 ElseIf Leaderboard.Count > 0 And Me.Controller.Preferences.FinalResultsPlayersToShow <> -1 Then
+                                    Me.ButtonFullLeaderboard.IsEnabled = False
                                     LoadResultsScreen()
                                 Else
                                     If Schedule.Count > ScheduleIndex + 1 Then
@@ -291,7 +292,10 @@ Partial Public Class VoteCount
         Catch ex As Exception
             Controller.LogEvent("VoteCount - ButtonContinuePresentation", ex)
             MessageBox.Show("Error: " & ex.Message, "Error")
+            ' A failed step leaves the button usable, so the presentation can still advance.
+            Me.ButtonContinuePresentation.IsEnabled = True
         End Try
+
     End Sub
 
     Private Sub ButtonPreviousRound_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ButtonPreviousRound.Click

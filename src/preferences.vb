@@ -657,6 +657,7 @@ Public Class Preferences
         TempPrefs = TempPrefs & "OpacityOnSlideBackgrounds=" & PrefOpacityOnSlideBackgrounds.ToString() & Environment.NewLine
         TempPrefs = TempPrefs & "ModifyVotesShowLeaderboard=" & PrefModifyVotesShowLeaderboard.ToString() & Environment.NewLine
         TempPrefs = TempPrefs & "FinalResultsWhenHidden=" & PrefFinalResultsWhenHidden.ToString() & Environment.NewLine
+        TempPrefs = TempPrefs & "FinalResultsShowBackgroundImage=" & PrefFinalResultsShowBackgroundImage.ToString() & Environment.NewLine
         TempPrefs = TempPrefs & "AutoHideTotalsRound=" & PrefAutoHideTotalsRound.ToString() & Environment.NewLine
         TempPrefs = TempPrefs & "HideLeaderboard=" & PrefHideLeaderboard.ToString() & Environment.NewLine
         TempPrefs = TempPrefs & "ShowGettingStartedWindow=" & PrefShowGettingStartedWindow.ToString() & Environment.NewLine
@@ -707,8 +708,8 @@ Public Class Preferences
 
     ''' <summary>
     ''' Rewrites proj.config in full with the project folder and the two optional values. The
-    ''' ProjectFolder line is included only when the folder exists. Otherwise the file still gets
-    ''' the other two values, and the next ReloadAppDataPreferences finds no folder.
+    ''' ProjectFolder line is written whenever a folder is set, even one that cannot be found for
+    ''' now, such as on a detached drive, so the stored folder is not forgotten.
     ''' </summary>
     Public Sub SaveAppDataPreferences()
         '''<summary>Saves the project folder preference</summary>
@@ -726,8 +727,10 @@ Public Class Preferences
                 MessageBox.Show(ex.Message, "Error")
             End Try
         Else
+            If Not String.IsNullOrEmpty(PrefProjectFolder) Then TempString = "ProjectFolder=" & PrefProjectFolder
             MessageBox.Show("Project Folder could not be set as it could not be found", "Error")
         End If
+
 
         'Write any optional preferences that have been set
         TempString = TempString & Environment.NewLine & "AutoUpdateSkipVersion=" & PrefAutoUpdateSkipVersion
@@ -876,6 +879,12 @@ Public Class Preferences
                         Dim test As Boolean
                         If (Boolean.TryParse(sPref("FinalResultsWhenHidden"), test)) Then
                             PrefFinalResultsWhenHidden = sPref("FinalResultsWhenHidden")
+                        End If
+                    End If
+                    If (sPref.ContainsKey("FinalResultsShowBackgroundImage")) Then
+                        Dim test As Boolean
+                        If (Boolean.TryParse(sPref("FinalResultsShowBackgroundImage"), test)) Then
+                            PrefFinalResultsShowBackgroundImage = sPref("FinalResultsShowBackgroundImage")
                         End If
                     End If
                     If (sPref.ContainsKey("AutoHideTotalsRound")) Then
@@ -1145,6 +1154,7 @@ Public Class Preferences
         PrefOpacityOnSlideBackgrounds = False
         PrefModifyVotesShowLeaderboard = True
         PrefFinalResultsWhenHidden = True
+        PrefFinalResultsShowBackgroundImage = False
         PrefAutoHideTotalsRound = -1
         PrefHideLeaderboard = "Never"
         PrefShowGettingStartedWindow = True
