@@ -694,11 +694,13 @@ Public Class DatabaseControllerCustomSlides
 
             Command.CommandText = Query
 
-            ' An empty string leaves that parameter unbound, so an empty value can't be searched
-            ' for. Numbers reach here already converted to text, so 0 becomes "0" and is bound.
-            If Not Input1 = "" Then Command.Parameters.Add(New System.Data.SQLite.SQLiteParameter("@input1", Input1))
-            If Not Input2 = "" Then Command.Parameters.Add(New System.Data.SQLite.SQLiteParameter("@input2", Input2))
-            If Not Input3 = "" Then Command.Parameters.Add(New System.Data.SQLite.SQLiteParameter("@input3", Input3))
+            ' Every parameter the query names is bound, an empty string included, so an empty
+            ' value is searched for as it is. Numbers reach here already converted to text, so 0
+            ' becomes "0".
+            If Query.Contains("@input1") Then Command.Parameters.Add(New System.Data.SQLite.SQLiteParameter("@input1", Input1))
+            If Query.Contains("@input2") Then Command.Parameters.Add(New System.Data.SQLite.SQLiteParameter("@input2", Input2))
+            If Query.Contains("@input3") Then Command.Parameters.Add(New System.Data.SQLite.SQLiteParameter("@input3", Input3))
+
 
             Dim SQLReader As System.Data.SQLite.SQLiteDataReader = Command.ExecuteReader()
 

@@ -545,8 +545,9 @@ Public Class DatabaseControllerSchedule
 
 #Region "DB SetupAndQueries"
     ''' <summary>
-    ''' Integer arguments arrive as strings. An empty string means "not given", and no parameter is
-    ''' added for it.
+    ''' Integer arguments arrive as strings. Every parameter the query names is bound, an empty
+    ''' string included.
+
     ''' </summary>
     Private Function DBQuerySelect(Query As String, Optional Input1 As String = "", Optional Input2 As String = "", Optional Input3 As String = "") As List(Of Dictionary(Of String, String))
         'Validate DB
@@ -561,15 +562,15 @@ Public Class DatabaseControllerSchedule
             conn.Open()
             command.CommandText = Query
             '1
-            If Input1 <> "" Then
+            If Query.Contains("@input1") Then
                 command.Parameters.Add(New SQLite.SQLiteParameter("@input1", Input1))
             End If
             '2
-            If Input2 <> "" Then
+            If Query.Contains("@input2") Then
                 command.Parameters.Add(New SQLite.SQLiteParameter("@input2", Input2))
             End If
             '3
-            If Input3 <> "" Then
+            If Query.Contains("@input3") Then
                 command.Parameters.Add(New SQLite.SQLiteParameter("@input3", Input3))
             End If
 
