@@ -261,8 +261,9 @@ Public Class CreateVotesFile
                 'Now check that the files do not already exist...
                 Dim ExceptionFiles As String = ""
                 ' Cleared by an existing file or an invalid name. Answering Yes to overwrite sets
-                ' it back to True.
+                ' it back to True only when every name is valid.
                 Dim CreateFileOK As Boolean = True
+                Dim HasInvalidName As Boolean = False
 
                 'Validate each of these before creating the file & the information therein
                 For Each Division In DivisionArray
@@ -277,6 +278,7 @@ Public Class CreateVotesFile
 
                         If Not Controller.IsValidFileName(Division.Trim) Then
                             CreateFileOK = False
+                            HasInvalidName = True
                             Controller.LogEvent("CreateVotesFile - CreateFile", "Invalid Division Name '" & Division.Trim & "'")
                             MessageBox.Show(Division.Trim & " contains invalid characters and was not created." & Environment.NewLine)
                         End If
@@ -287,7 +289,7 @@ Public Class CreateVotesFile
                 'Were there any exceptions when checking files?
                 If ExceptionFiles <> "" Then
                     If MessageBox.Show("The following divisions already exist:" & Environment.NewLine & ExceptionFiles & Environment.NewLine & Environment.NewLine & "Would you like to overwrite these files?", "Overwrite Files?", MessageBoxButton.YesNo) = MessageBoxResult.Yes Then
-                        CreateFileOK = True
+                        CreateFileOK = Not HasInvalidName
                     Else
                         ' CreateFileOK stays False, so nothing is written.
                         MessageBox.Show("No files have been created or modified")
@@ -300,11 +302,19 @@ Public Class CreateVotesFile
                     'Validate the currnt list of fixtures against the bye rounds
                     Fixture.Item(TryCast(ComboBoxRound.SelectedValue, ComboBoxItem).Content - 1) = TextBoxMatchNames.Text
 
+                    ' Only the current round was validated above, so a comma left in any other
+                    ' round stops the write before it can split a line of the file.
+                    If Fixture.Exists(Function(RoundText) RoundText IsNot Nothing AndAlso RoundText.Contains(",")) Then
+                        MessageBox.Show("Match names cannot contain a comma (,) character. Please remove the comma to continue.")
+                        Exit Sub
+                    End If
+
                     'Variables
                     Dim RoundCount As Integer = 0
                     ' Built once from every round and written unchanged to each division file, so
-                    ' all divisions share the same rows.
-                    Dim FileText As String = Nothing
+                    ' all divisions share the same rows. With no matches in any round, each file
+                    ' is written empty.
+                    Dim FileText As String = ""
 
                     'Generate the file here
                     For Each Match In Fixture
@@ -342,11 +352,12 @@ Public Class CreateVotesFile
                             'Set to write
                             Try
                                 ' False replaces any existing file instead of appending to it.
-                                Dim Writer = New StreamWriter(Controller.Preferences.ProjectFolderVotes & Division.Trim & ".csv", False)
-                                ' Trim drops the trailing newline of the last row, so WriteLine
-                                ' leaves exactly one line ending.
-                                Writer.WriteLine(FileText.Trim)
-                                Writer.Close()
+                                Using Writer = New StreamWriter(Controller.Preferences.ProjectFolderVotes & Division.Trim & ".csv", False)
+                                    ' Trim drops the trailing newline of the last row, so WriteLine
+                                    ' leaves exactly one line ending.
+                                    Writer.WriteLine(FileText.Trim)
+                                End Using
+
                             Catch ex As Exception
                                 Controller.LogEvent("CreateVotesFile - Saving", ex)
                                 ' A failed division does not stop the loop. The other divisions
