@@ -213,6 +213,7 @@ Public Class Archives
             End If
 
             If CancelRestore = False Then
+                Dim AllRestored As Boolean = True
                 For Each VoteFileWithinArchive As String In SelectedArchiveVoteFiles
                     ' Each file has its own Try, so one failed copy is logged and reported while
                     ' the remaining files are still attempted.
@@ -225,7 +226,7 @@ Public Class Archives
                     Catch ex As Exception
                         Controller.LogEvent("RestoreArchive - Restoring", ex)
                         MessageBox.Show("Error: " & ex.Message, "Error")
-
+                        AllRestored = False
                     End Try
 
                 Next
@@ -233,7 +234,9 @@ Public Class Archives
                 ' Rebuilding the list clears the file selection, so the restored file must be
                 ' picked again before any further action.
                 UpdateArchiveVoteFileList() 'update the list to reflect changes to vote archive files
-                MessageBox.Show("The archived file has been successfully restored and can now be accessed from within the program.", "Archive Restored")
+                ' Success is reported only when every file was copied.
+                If AllRestored Then MessageBox.Show("The archived file has been successfully restored and can now be accessed from within the program.", "Archive Restored")
+
 
             Else
                 MessageBox.Show("No files have been affected", "Restore Cancelled")

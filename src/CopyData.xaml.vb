@@ -30,7 +30,7 @@ Public Class CopyData
         SelectedVoteFiles.Clear()
         WrapPanelVoteFileList.Children.Clear()
         If Directory.Exists(Controller.Preferences.ProjectFolder & "\Votes") Then
-            Dim files As String() = Directory.GetFiles(Controller.Preferences.ProjectFolder & "\Votes\")
+            Dim files As String() = Directory.GetFiles(Controller.Preferences.ProjectFolder & "\Votes\", "*.csv")
             If (files.Length > 0) Then
                 Dim i As Integer = 0
                 Dim temp As System.Windows.Controls.CheckBox

@@ -178,6 +178,7 @@ Public Class RestoreBackup
 			If confirmRestore Then
 
 				'If all seems to be well copy the file
+				Dim AllRestored As Boolean = True
 				For Each votefile In SelectedBackupVoteFiles
 					Try
 						Dim originalVoteFilePath As String = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\PelveTec\Backups\" & SelectedBackup & "\" & votefile & ".csv"
@@ -189,10 +190,13 @@ Public Class RestoreBackup
 						' tried.
 						Controller.LogEvent("RestoreBackup - Restoring", ex)
 						MessageBox.Show("Error: " & ex.Message, "Error")
+						AllRestored = False
 					End Try
 				Next
 
-				MessageBox.Show("The backup has been successfully restored and can now be accessed from within the program.", "Backup Restored")
+				' Success is reported only when every file was copied.
+				If AllRestored Then MessageBox.Show("The backup has been successfully restored and can now be accessed from within the program.", "Backup Restored")
+
 			Else
 				MessageBox.Show("No files have been affected", "Restore Cancelled")
 			End If

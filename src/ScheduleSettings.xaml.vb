@@ -214,7 +214,7 @@ Public Class ScheduleSettings
                 Me.RegisterName("ButtonDeleteSlide_" & o("ID"), ButtonDeleteSlide)
                 Me.RegisterName("ButtonEditSlide_" & o("ID"), ButtonEditSlide)
                 Me.RegisterName("ImageMoveUp_" & o("ID"), ImageMoveUp)
-                Me.RegisterName("ImageMoveDown_" & o("ID"), ImageMoveUp)
+                Me.RegisterName("ImageMoveDown_" & o("ID"), ImageMoveDown)
 
                 n = n + 1
 

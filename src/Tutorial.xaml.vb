@@ -17,12 +17,14 @@ Public Class Tutorial
     Public Sub New(TutorialSection As String, ShowAlwaysShowButton As Boolean)
         InitializeComponent()
         ' For an empty or whitespace section, the placeholder text stays visible, no radio button
-        ' is checked, and the section name stays Nothing.
+        ' is checked, and the section name stays Nothing. UpdateTutorialContent runs last, so an
+        ' unknown name ends with an empty section name and the placeholder shown.
         If Not String.IsNullOrWhiteSpace(TutorialSection) Then
-            UpdateTutorialContent(TutorialSection)
             CurrentTutorialSectionName = TutorialSection
             TextBlockNoSection.Visibility = Windows.Visibility.Collapsed
+            UpdateTutorialContent(TutorialSection)
         End If
+
 
         If Not ShowAlwaysShowButton Then
             HideAlwaysShowButton()
