@@ -426,7 +426,7 @@ Public Class Controller
 
         Try
 
-            Dim request As System.Net.HttpWebRequest = System.Net.WebRequest.Create("http://tallyapp.example/news.xml")
+            Dim request As System.Net.HttpWebRequest = System.Net.WebRequest.Create("https://tallyapp.example/news.xml")
 
             If ManuallyRun Then
                 request.Timeout = 5000

@@ -290,13 +290,14 @@ Public Class ModifyVotesCC
                     Dim VoteFile As String = Controller.Preferences.ProjectFolderVotes & CType(ComboBoxDivisionList.SelectedValue, ComboBoxItem).Content & ".csv"
                     ' StreamWriter with only a path overwrites the file, so the whole division is
                     ' rewritten from StringArray.
-                    Dim file = New System.IO.StreamWriter(VoteFile)
+                    Using file = New System.IO.StreamWriter(VoteFile)
 
-                    For Each line_ As String() In StringArray
-                        file.WriteLine(String.Join(",", line_))
-                    Next
+                        For Each line_ As String() In StringArray
+                            file.WriteLine(String.Join(",", line_))
+                        Next
 
-                    file.Close()
+                    End Using
+
                     ' The card closes only after the write succeeds; if an exception is raised it
                     ' stays open and the message is shown.
                     Window.GetWindow(sender).Close()
@@ -338,7 +339,8 @@ Public Class ModifyVotesCC
     ''' is open for editing.
     ''' </summary>
     Private Sub TextBlockMatchName_LostFocus(sender As Object, e As EventArgs)
-        If Not MatchNameBeingEdited Then Exit Sub
+        ' A name with a comma would split its CSV line, so it is not stored and the box stays open.
+        If Not MatchNameBeingEdited OrElse sender.Text.Contains(",") Then Exit Sub
         sender.Select(0, 0)
 
         Dim AllVotes As Array = Votes.GetAllVotes
@@ -346,13 +348,16 @@ Public Class ModifyVotesCC
         AllVotes(Votes.GetFullVotesMatchID(CurrentRound, CInt(sender.Name.Substring(18))))(1) = sender.Text
 
         Dim VoteFile As String = Controller.Preferences.ProjectFolderVotes & CType(ComboBoxDivisionList.SelectedValue, ComboBoxItem).Content & ".csv"
-        Dim file = New System.IO.StreamWriter(VoteFile)
-
-        For Each line As String() In AllVotes
-            file.WriteLine(String.Join(",", line))
-        Next
-
-        file.Close()
+        Try
+            Using file = New System.IO.StreamWriter(VoteFile)
+                For Each line As String() In AllVotes
+                    file.WriteLine(String.Join(",", line))
+                Next
+            End Using
+        Catch ex As Exception
+            Controller.LogEvent("ModifyVotes - TextBlockMatchName_LostFocus. Writing.", ex)
+            MessageBox.Show("Error: " & ex.Message, "Error")
+        End Try
 
         sender.IsReadOnly = True
         sender.BorderThickness = New Thickness(0)
@@ -360,7 +365,7 @@ Public Class ModifyVotesCC
         MatchNameBeingEdited = False
     End Sub
     Private Sub TextBlockMatchName_KeyDown(sender As Object, e As KeyEventArgs)
-        If Not MatchNameBeingEdited Then Exit Sub
+        If Not MatchNameBeingEdited OrElse sender.Text.Contains(",") Then Exit Sub
         ' Enter and Return are the same key in WPF. Escape also keeps the typed name; no previous
         ' name is restored.
         If e.Key = Key.Enter Or e.Key = Key.Return Or e.Key = Key.Tab Or e.Key = Key.Escape Then
@@ -370,15 +375,15 @@ Public Class ModifyVotesCC
             AllVotes(Votes.GetFullVotesMatchID(CurrentRound, CInt(sender.Name.Substring(18))))(1) = sender.Text
 
             Dim VoteFile As String = Controller.Preferences.ProjectFolderVotes & CType(ComboBoxDivisionList.SelectedValue, ComboBoxItem).Content & ".csv"
-            Dim file = New System.IO.StreamWriter(VoteFile)
             Try
-                For Each line As String() In AllVotes
-                    file.WriteLine(String.Join(",", line))
-                Next
-                file.Close()
+                Using file = New System.IO.StreamWriter(VoteFile)
+                    For Each line As String() In AllVotes
+                        file.WriteLine(String.Join(",", line))
+                    Next
+                End Using
             Catch ex As Exception
-                file.Close()
                 Controller.LogEvent("ModifyVotes - TextBlockMatchName_KeyDown. Writing.", ex)
+
                 MessageBox.Show("Error: " & ex.Message, "Error")
             End Try
 
