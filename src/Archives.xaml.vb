@@ -237,7 +237,6 @@ Public Class Archives
                 ' Success is reported only when every file was copied.
                 If AllRestored Then MessageBox.Show("The archived file has been successfully restored and can now be accessed from within the program.", "Archive Restored")
 
-
             Else
                 MessageBox.Show("No files have been affected", "Restore Cancelled")
 

@@ -540,7 +540,6 @@ Public Class Controller
             OriginalHeight = OriginalImage.Height
         End Using
 
-
         Dim NewImage As New Windows.Media.Imaging.BitmapImage
         NewImage.BeginInit()
         NewImage.CacheOption = Windows.Media.Imaging.BitmapCacheOption.OnLoad

@@ -19,7 +19,6 @@ Public Class ConvertVotesMyNetball
     ''' Runs in stages: collect team names, let the user confirm the codes, convert each round row,
     ''' then ask for a file name and write to the votes folder. Any exception during conversion is
     ''' logged and shown, and then nothing is saved.
-
     ''' </summary>
     Private Sub ButtonConvert_Click(sender As Object, e As RoutedEventArgs) Handles ButtonConvert.Click
         Dim fileStrings As String()

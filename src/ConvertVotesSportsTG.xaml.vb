@@ -38,7 +38,6 @@ Public Class ConvertVotesSportsTG
                     If Not teamNames.ContainsValue(Strings.Left(lineArray(6), 3)) Then
                         teamNames.Add(lineArray(6), Strings.Left(lineArray(6), 3))
 
-
                     ElseIf lineArray(6).Count >= 4 AndAlso Not teamNames.ContainsValue(lineArray(6).Substring(0, 4)) Then
                         teamNames.Add(lineArray(6), lineArray(6).Substring(0, 4))
 
@@ -218,7 +217,6 @@ Public Class ConvertVotesSportsTG
             ' A failed conversion saves nothing, not the groups built before the error.
             resultVoteStrings.Clear()
             Controller.LogEvent("ConvertVotes - Converting", ex)
-
             MessageBox.Show("Please ensure the votes are valid." & Environment.NewLine & "Error: " & ex.Message, "An error occurred")
         End Try
 

@@ -357,7 +357,6 @@ Public Class CreateVotesFile
                                     ' leaves exactly one line ending.
                                     Writer.WriteLine(FileText.Trim)
                                 End Using
-
                             Catch ex As Exception
                                 Controller.LogEvent("CreateVotesFile - Saving", ex)
                                 ' A failed division does not stop the loop. The other divisions

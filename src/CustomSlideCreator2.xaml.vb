@@ -395,7 +395,6 @@ Public Class CustomSlideCreator2
                             ' path. Only entries that match no stored row are treated as new and
                             ' added, even when picked from inside that folder.
                             If Not SlideImagesRaw.Exists(Function(Row) Controller.Preferences.ProjectFolderImagesCustomSlides & Row.Item("ImageName") = ImageElement) Then
-
                                 Controller.DatabaseCustomSlides.AddSlideContentImage(CurrentSlideID, ImageElement)
                             End If
                         Next

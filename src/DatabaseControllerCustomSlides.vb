@@ -701,7 +701,6 @@ Public Class DatabaseControllerCustomSlides
             If Query.Contains("@input2") Then Command.Parameters.Add(New System.Data.SQLite.SQLiteParameter("@input2", Input2))
             If Query.Contains("@input3") Then Command.Parameters.Add(New System.Data.SQLite.SQLiteParameter("@input3", Input3))
 
-
             Dim SQLReader As System.Data.SQLite.SQLiteDataReader = Command.ExecuteReader()
 
             'Start reading lines

@@ -193,7 +193,6 @@ Public Class DatabaseControllerSchedule
             ScheduleItemNew = ScheduleItem.Item(0)
         End If
         Return ScheduleItemNew
-
     End Function
 
     ''' <summary>
@@ -547,7 +546,6 @@ Public Class DatabaseControllerSchedule
     ''' <summary>
     ''' Integer arguments arrive as strings. Every parameter the query names is bound, an empty
     ''' string included.
-
     ''' </summary>
     Private Function DBQuerySelect(Query As String, Optional Input1 As String = "", Optional Input2 As String = "", Optional Input3 As String = "") As List(Of Dictionary(Of String, String))
         'Validate DB

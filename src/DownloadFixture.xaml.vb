@@ -246,7 +246,6 @@ Public Class DownloadFixture
             For Each dic As Dictionary(Of String, String) In DBResultFixtureTemp
                 ' ListOfRoundsPresent holds Integers, so each Round string is converted to a
                 ' number when it is checked and added. Rows with a non-numeric Round are left out.
-
                 If IsNumeric(dic("Round")) AndAlso Not ListOfRoundsPresent.Contains(dic("Round")) Then
                     ListOfRoundsPresent.Add(dic("Round"))
                     If dic("Round") > HighestRoundNumber Then
@@ -462,7 +461,6 @@ Public Class DownloadFixture
                         ' so it must end with a path separator.
                         Dim CanWrite As Boolean = Controller.IsValidFileName(Division)
                         If CanWrite AndAlso IO.File.Exists(Controller.Preferences.ProjectFolderVotes & Division & ".csv") Then
-
                             'vote file already exists - ask whether to overwrite it or skip it
                             CanWrite = False
                             If (MessageBox.Show("A vote file with the name '" & Division & "' already exists." & Environment.NewLine _

@@ -458,7 +458,6 @@ Public Class EditFixture
         If MessageBox.Show("Create Round " & TotalRounds + 1 & "?", "Confirm", MessageBoxButton.YesNo) = Windows.MessageBoxResult.Yes Then
             FullVotes.Add({(TotalRounds + 1).ToString, "Match Name"})
             UnsavedEdits = True
-
             UpdateRoundComboBox()
             ' Setting the selection raises SelectionChanged, which rebuilds the grid. That is how
             ' the text box for row 0 exists for FindName below.

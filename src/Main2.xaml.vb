@@ -393,7 +393,6 @@ Partial Public Class Main2
                     WrapPanelVotes.Visibility = Windows.Visibility.Visible
                 End If
             End If
-
         Catch ex As Exception
             Controller.LogEvent("Main - ValidateProjectFolder", ex)
             MessageBox.Show(ex.Message, "Error")

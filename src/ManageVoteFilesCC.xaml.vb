@@ -355,7 +355,6 @@ Public Class ManageVoteFilesCC
                     If AlreadyExistsText <> "" Then
                         If MessageBox.Show("The following divisions already exist:" & Environment.NewLine & AlreadyExistsText & Environment.NewLine & Environment.NewLine & "Would you like to overwrite these files?", "Overwrite Files?", MessageBoxButton.YesNo) = MessageBoxResult.Yes Then
                             CanCreate = Not HasInvalidName
-
                         Else
                             MessageBox.Show("No files have been created or modified")
                         End If

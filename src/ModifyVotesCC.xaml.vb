@@ -383,7 +383,6 @@ Public Class ModifyVotesCC
                 End Using
             Catch ex As Exception
                 Controller.LogEvent("ModifyVotes - TextBlockMatchName_KeyDown. Writing.", ex)
-
                 MessageBox.Show("Error: " & ex.Message, "Error")
             End Try
 
@@ -402,7 +401,6 @@ Public Class ModifyVotesCC
         GridVoteEntry.RowDefinitions.Clear()
 
         If ComboBoxRoundList.SelectedIndex >= 0 And ComboBoxDivisionList.SelectedIndex >= 0 Then
-
             Dim i As Integer = 0
 
             ' The order of this dictionary sets the index i that the Insert/Edit and match name

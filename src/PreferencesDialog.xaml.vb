@@ -437,7 +437,6 @@ Partial Public Class PreferencesDialog
         cd.FullOpen = True
         ' Seeds the dialog from the second colour box, under the same rule as the first.
         If Regex.IsMatch(TextBoxBackgroundColour2.Text, "#[0-9a-fA-F]{6}") And TextBoxBackgroundColour2.Text.Length = 7 Then cd.Color = System.Drawing.ColorTranslator.FromHtml(TextBoxBackgroundColour2.Text)
-
         cd.ShowDialog()
         ' Same conversion as the first picker: eight hex digits AARRGGBB, with the alpha pair
         ' dropped to leave "#RRGGBB".

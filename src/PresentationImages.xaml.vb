@@ -1405,7 +1405,6 @@ Public Class PresentationImages
                                 Dim ImageRotation As System.Drawing.RotateFlipType = System.Drawing.RotateFlipType.RotateNoneFlipNone
                                 ' Setup a bitmap to process the file
                                 Dim pic As System.Drawing.Bitmap = System.Drawing.Image.FromStream(New MemoryStream(File.ReadAllBytes(strSelectedfiles)))
-
                                 'create a collection to hold EXIF values
                                 Dim pPis() As PropertyItem = pic.PropertyItems
                                 ' Create a boolean property for when EXIF exists

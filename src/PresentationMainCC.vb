@@ -541,4 +541,3 @@ Public Class PresentationMainCC
         ButtonStartPresentation.IsEnabled = True
     End Sub
 End Class
-

@@ -196,7 +196,6 @@ Public Class RestoreBackup
 
 				' Success is reported only when every file was copied.
 				If AllRestored Then MessageBox.Show("The backup has been successfully restored and can now be accessed from within the program.", "Backup Restored")
-
 			Else
 				MessageBox.Show("No files have been affected", "Restore Cancelled")
 			End If

@@ -270,7 +270,6 @@ Partial Public Class SendDataToSupport
                             Controller.LogEvent("SendDataToSupport - DoWork", ex)
                             MessageBox.Show("Support data could not be saved." & Environment.NewLine & ex.Message, "Error")
                         End Try
-
                     Else
                         Controller.LogEvent("SendDataToSupport - bgworker_DoWork", "Support Data not found/created")
                         MessageBox.Show("Support data could not be found", "Error")

@@ -25,7 +25,6 @@ Public Class Tutorial
             UpdateTutorialContent(TutorialSection)
         End If
 
-
         If Not ShowAlwaysShowButton Then
             HideAlwaysShowButton()
         End If

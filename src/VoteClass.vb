@@ -862,7 +862,6 @@ Public Class VoteClass
                     ' Records are kept as String arrays, the type every reader of FullVotes casts
                     ' them to.
                     Converted.Add(SingleSplitMatch.ToArray(GetType(String)))
-
                 Next
             Next
             FullVotes = Converted.ToArray()

@@ -295,7 +295,6 @@ Partial Public Class VoteCount
             ' A failed step leaves the button usable, so the presentation can still advance.
             Me.ButtonContinuePresentation.IsEnabled = True
         End Try
-
     End Sub
 
     Private Sub ButtonPreviousRound_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ButtonPreviousRound.Click

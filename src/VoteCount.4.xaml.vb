@@ -528,7 +528,6 @@ Partial Public Class VoteCount
                         TextBoxRound.Focusable = False
                         ButtonContinuePresentation.Focus()
                         If ButtonContinuePresentation.IsEnabled = True Then ButtonContinuePresentation.RaiseEvent(New RoutedEventArgs(Primitives.ButtonBase.ClickEvent))
-
                     End If
                 End If
 

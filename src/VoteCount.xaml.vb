@@ -274,7 +274,6 @@ Partial Public Class VoteCount
                     RevealFromTop = True
                 End If
 
-
                 'pick highest vote count
                 For Each row As Array In Votes.GetAllVotes()
                     ' Each row holds two leading fields and then a pair per vote getter. For
@@ -546,7 +545,6 @@ Partial Public Class VoteCount
                         ButtonNextRound.IsEnabled = True
                         TextBoxRound.IsEnabled = True
                     End If
-
 
                     ' At round 1 there is no earlier round to go back to.
                     If CurrentRound <= 1 Then

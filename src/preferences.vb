@@ -731,7 +731,6 @@ Public Class Preferences
             MessageBox.Show("Project Folder could not be set as it could not be found", "Error")
         End If
 
-
         'Write any optional preferences that have been set
         TempString = TempString & Environment.NewLine & "AutoUpdateSkipVersion=" & PrefAutoUpdateSkipVersion
         TempString = TempString & Environment.NewLine & "PreviousNewsMessageID=" & PrefPreviousNewsMessageID
