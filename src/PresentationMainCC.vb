@@ -363,7 +363,7 @@ Public Class PresentationMainCC
         TimerSecondScreenMessage.Start()
     End Sub
 
-    Private Sub HideSecondScreenMessage()
+    Private Sub HideSecondScreenMessage(Optional sender As Object = Nothing, Optional e As EventArgs = Nothing)
         TimerSecondScreenMessage.Stop()
         TextBlockSecondScreenMessage.Visibility = Windows.Visibility.Hidden
     End Sub
