@@ -33,9 +33,9 @@ Public Class ConvertVotesMyNetball
 
             Dim pointsValue As Integer = 0
             Dim tmpString As String = ""
-            Dim youngChampFile As New ArrayList
+            Dim roundLine As New ArrayList
             Dim voteBreakdown As String()
-            Dim players As New Dictionary(Of String, String)
+            Dim teamNames As New Dictionary(Of String, String)
             If CheckBoxAddShortTeamNames.IsChecked Then
                 For Each fLine As String In fileStrings
                     fLine = fLine.Replace(ControlChars.Quote, "")
@@ -50,16 +50,16 @@ Public Class ConvertVotesMyNetball
                             While strValues(3).IndexOf("[") > -1
                                 strValues(3) = strValues(3).Substring(strValues(3).IndexOf("["))
                                 Dim tmpTeamName As String = strValues(3).Substring(1, strValues(3).IndexOf("]") - 1)
-                                If Not players.Keys.Contains(tmpTeamName) Then
+                                If Not teamNames.Keys.Contains(tmpTeamName) Then
                                     ' The default code is the first 3 letters. If another team
                                     ' already uses that code, the first 4 letters are tried.
                                     ' Otherwise the code is left blank for the user to enter.
-                                    If Not players.ContainsValue(Strings.Left(tmpTeamName, 3)) Then
-                                        players.Add(tmpTeamName, Strings.Left(tmpTeamName, 3))
-                                    ElseIf tmpTeamName.Count >= 4 AndAlso Not players.ContainsValue(tmpTeamName.Substring(0, 4)) Then
-                                        players.Add(tmpTeamName, tmpTeamName.Substring(0, 4))
+                                    If Not teamNames.ContainsValue(Strings.Left(tmpTeamName, 3)) Then
+                                        teamNames.Add(tmpTeamName, Strings.Left(tmpTeamName, 3))
+                                    ElseIf tmpTeamName.Count >= 4 AndAlso Not teamNames.ContainsValue(tmpTeamName.Substring(0, 4)) Then
+                                        teamNames.Add(tmpTeamName, tmpTeamName.Substring(0, 4))
                                     Else
-                                        players.Add(tmpTeamName, "")
+                                        teamNames.Add(tmpTeamName, "")
                                     End If
                                 End If
                                 strValues(3) = strValues(3).Substring(strValues(3).IndexOf("]") + 1)
@@ -93,34 +93,34 @@ Public Class ConvertVotesMyNetball
                 Grid.SetRow(description, 0)
                 shortNamesGrid.Children.Add(description)
 
-                Dim playersGrid As New Grid()
-                playersGrid.ColumnDefinitions.Add(New ColumnDefinition)
-                playersGrid.ColumnDefinitions.Add(New ColumnDefinition)
-                playersGrid.ColumnDefinitions(1).Width = New GridLength(70)
+                Dim teamsGrid As New Grid()
+                teamsGrid.ColumnDefinitions.Add(New ColumnDefinition)
+                teamsGrid.ColumnDefinitions.Add(New ColumnDefinition)
+                teamsGrid.ColumnDefinitions(1).Width = New GridLength(70)
 
                 Dim cnt As Integer = 0
-                For Each player In players
-                    playersGrid.RowDefinitions.Add(New RowDefinition)
+                For Each team In teamNames
+                    teamsGrid.RowDefinitions.Add(New RowDefinition)
 
-                    Dim playerLbl As New TextBlock
-                    Dim playerTxtBox As New TextBox
-                    playerLbl.Height = 27
-                    playerTxtBox.Height = 27
-                    playerTxtBox.Width = 50
-                    playerTxtBox.FontSize = 18
-                    playerLbl.FontSize = 18
-                    playerLbl.Margin = New Thickness(10)
-                    playerTxtBox.Margin = New Thickness(10)
+                    Dim teamLbl As New TextBlock
+                    Dim teamTxtBox As New TextBox
+                    teamLbl.Height = 27
+                    teamTxtBox.Height = 27
+                    teamTxtBox.Width = 50
+                    teamTxtBox.FontSize = 18
+                    teamLbl.FontSize = 18
+                    teamLbl.Margin = New Thickness(10)
+                    teamTxtBox.Margin = New Thickness(10)
                     ' Codes typed by the user are limited to 5 characters.
-                    playerTxtBox.MaxLength = 5
+                    teamTxtBox.MaxLength = 5
 
-                    playerTxtBox.VerticalAlignment = VerticalAlignment.Center
-                    playerLbl.VerticalAlignment = VerticalAlignment.Center
+                    teamTxtBox.VerticalAlignment = VerticalAlignment.Center
+                    teamLbl.VerticalAlignment = VerticalAlignment.Center
 
-                    playerLbl.Text = player.Key
-                    playerTxtBox.Text = player.Value
-                    playerLbl.ToolTip = player.Key
-                    playerLbl.TextTrimming = TextTrimming.CharacterEllipsis
+                    teamLbl.Text = team.Key
+                    teamTxtBox.Text = team.Value
+                    teamLbl.ToolTip = team.Key
+                    teamLbl.TextTrimming = TextTrimming.CharacterEllipsis
 
                     ' Each text box is registered in this window's name scope under its row number
                     ' so it can be found again after the dialog closes. RegisterName throws if the
@@ -130,21 +130,21 @@ Public Class ConvertVotesMyNetball
                     If nameControl IsNot Nothing Then
                         UnregisterName("TextBoxShortTeamCode_" & cnt)
                     End If
-                    RegisterName("TextBoxShortTeamCode_" & cnt, playerTxtBox)
+                    RegisterName("TextBoxShortTeamCode_" & cnt, teamTxtBox)
 
-                    Grid.SetColumn(playerLbl, 0)
-                    Grid.SetColumn(playerTxtBox, 1)
+                    Grid.SetColumn(teamLbl, 0)
+                    Grid.SetColumn(teamTxtBox, 1)
 
-                    Grid.SetRow(playerLbl, cnt)
-                    Grid.SetRow(playerTxtBox, cnt)
+                    Grid.SetRow(teamLbl, cnt)
+                    Grid.SetRow(teamTxtBox, cnt)
 
-                    playersGrid.Children.Add(playerLbl)
-                    playersGrid.Children.Add(playerTxtBox)
+                    teamsGrid.Children.Add(teamLbl)
+                    teamsGrid.Children.Add(teamTxtBox)
                     cnt += 1
                 Next
 
-                Dim playersScrollView As New ScrollViewer()
-                playersScrollView.VerticalScrollBarVisibility = ScrollBarVisibility.Auto
+                Dim teamsScrollView As New ScrollViewer()
+                teamsScrollView.VerticalScrollBarVisibility = ScrollBarVisibility.Auto
 
                 Dim dlgConfirmShortNamesButton As New Button
                 dlgConfirmShortNamesButton.Content = "Set Short Names"
@@ -156,30 +156,30 @@ Public Class ConvertVotesMyNetball
                     dlgConfirmShortNames.Close()
                 End Sub)
                 Grid.SetRow(dlgConfirmShortNamesButton, 2)
-                Grid.SetRow(playersScrollView, 1)
+                Grid.SetRow(teamsScrollView, 1)
 
-                playersScrollView.Content = playersGrid
-                shortNamesGrid.Children.Add(playersScrollView)
+                teamsScrollView.Content = teamsGrid
+                shortNamesGrid.Children.Add(teamsScrollView)
                 dlgConfirmShortNames.Content = shortNamesGrid
                 shortNamesGrid.Children.Add(dlgConfirmShortNamesButton)
                 ' Blocks until the dialog closes. Closing it with the title-bar button also
                 ' continues, and the codes are read as they stand.
                 dlgConfirmShortNames.ShowDialog()
 
-                Dim updatedPlayers As New Dictionary(Of String, String)
-                For Each player As KeyValuePair(Of String, String) In players
+                Dim shortNamesUpdated As New Dictionary(Of String, String)
+                For Each team As KeyValuePair(Of String, String) In teamNames
                     ' Rebuilds the map from the edited text boxes, read in the order their rows
                     ' were built. A code cleared by the user becomes an empty string, and those
                     ' players are written without a code.
-                    updatedPlayers.Add(player.Key, FindName("TextBoxShortTeamCode_" & updatedPlayers.Count).Text)
+                    shortNamesUpdated.Add(team.Key, FindName("TextBoxShortTeamCode_" & shortNamesUpdated.Count).Text)
                 Next
-                players = updatedPlayers
+                teamNames = shortNamesUpdated
 
             End If
 
             ' And binds tighter than Or. Conversion runs when codes were requested and at least
             ' one team was found, or whenever codes were not requested.
-            If CheckBoxAddShortTeamNames.IsChecked And players.Count > 0 Or Not CheckBoxAddShortTeamNames.IsChecked Then
+            If CheckBoxAddShortTeamNames.IsChecked And teamNames.Count > 0 Or Not CheckBoxAddShortTeamNames.IsChecked Then
                 Dim skippedRounds As String = ""
                 For Each tmpstring In fileStrings
                     tmpstring = tmpstring.Replace(ControlChars.Quote, "")
@@ -189,13 +189,13 @@ Public Class ConvertVotesMyNetball
                             ' Each row overwrites this value, so the last row's grade name becomes
                             ' the default vote file name.
                             ProjectName = strValues(0)
-                            youngChampFile = New ArrayList
+                            roundLine = New ArrayList
 
                             ' Rows whose round number is not numeric are listed and reported
                             ' instead of converted.
                             If IsNumeric(strValues(1).Trim) Then
-                                youngChampFile.Add(strValues(1).Trim)
-                                youngChampFile.Add(strValues(2).Trim)
+                                roundLine.Add(strValues(1).Trim)
+                                roundLine.Add(strValues(2).Trim)
 
                                 voteBreakdown = Split(strValues(3), ";")
 
@@ -219,8 +219,8 @@ Public Class ConvertVotesMyNetball
                                             Dim PlayerNameBreakdown = Split(PlayerBreakdown(1), ",")
                                             If PlayerNameBreakdown.Count >= 3 Then
                                                 If CheckBoxAddShortTeamNames.IsChecked Then
-                                                    If Not String.IsNullOrWhiteSpace(players(PlayerNameBreakdown(2).Trim)) Then
-                                                        PlayerName = PlayerNameBreakdown(1).Trim & " " & PlayerNameBreakdown(0).Trim & " (" & players(PlayerNameBreakdown(2).Trim) & ")"
+                                                    If Not String.IsNullOrWhiteSpace(teamNames(PlayerNameBreakdown(2).Trim)) Then
+                                                        PlayerName = PlayerNameBreakdown(1).Trim & " " & PlayerNameBreakdown(0).Trim & " (" & teamNames(PlayerNameBreakdown(2).Trim) & ")"
                                                     Else
                                                         PlayerName = PlayerNameBreakdown(1).Trim & " " & PlayerNameBreakdown(0).Trim
                                                     End If
@@ -233,15 +233,15 @@ Public Class ConvertVotesMyNetball
                                         ' Entries without a name are dropped. Their points are not
                                         ' written.
                                         If Not String.IsNullOrWhiteSpace(PlayerName) And Not String.IsNullOrWhiteSpace(PlayerPoints) And IsNumeric(PlayerPoints) Then
-                                            youngChampFile.Add(PlayerName)
-                                            youngChampFile.Add(PlayerPoints)
+                                            roundLine.Add(PlayerName)
+                                            roundLine.Add(PlayerPoints)
                                         End If
                                     End If
                                 Next
                                 ' One output line per round: the round number, the second column,
                                 ' then alternating name and points, e.g. "1,...,Jane Smith
                                 ' (Haw),3".
-                                voteString.Add(String.Join(",", youngChampFile.ToArray))
+                                voteString.Add(String.Join(",", roundLine.ToArray))
                             Else
                                 skippedRounds = skippedRounds & strValues(1).Trim & Environment.NewLine
                             End If
@@ -266,18 +266,18 @@ Public Class ConvertVotesMyNetball
         If voteString.Count > 0 Then
             ProjectName = InputBox("Please enter a name for this Vote file (eg. Senior Football B&F)", "Enter Vote File Name", ProjectName)
             If Controller.IsValidFileName(ProjectName) Then
-                Dim fileExists As Boolean = False
+                Dim CanWrite As Boolean = False
                 ' The flag becomes True when the file is new or the user agrees to overwrite it.
                 ' Only then is the file written.
                 If IO.File.Exists(Controller.Preferences.ProjectFolderVotes & ProjectName & ".csv") Then
                     If MessageBox.Show("A Votes file with this name already exists." & Environment.NewLine & "Would you like to overwrite this file?", "File Exists", MessageBoxButton.YesNo) = MessageBoxResult.Yes Then
-                        fileExists = True
+                        CanWrite = True
                     End If
                 Else
-                    fileExists = True
+                    CanWrite = True
                 End If
 
-                If fileExists Then
+                If CanWrite Then
                     Try
                         ' False truncates any existing file instead of appending to it.
                         Using streamWriter = New StreamWriter(Controller.Preferences.ProjectFolderVotes & ProjectName & ".csv", False)

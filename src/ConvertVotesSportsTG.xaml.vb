@@ -119,8 +119,8 @@ Public Class ConvertVotesSportsTG
 
                     Grid.SetColumn(TeamText, 0)
                     Grid.SetColumn(ShortNameTextBox, 1)
-                    Grid.SetRow(TeamText, CInt(rowCount))
-                    Grid.SetRow(ShortNameTextBox, CInt(rowCount))
+                    Grid.SetRow(TeamText, rowCount)
+                    Grid.SetRow(ShortNameTextBox, rowCount)
                     ShortTeamsGrid.Children.Add(TeamText)
                     ShortTeamsGrid.Children.Add(ShortNameTextBox)
                     rowCount += 1
@@ -266,20 +266,20 @@ Public Class ConvertVotesSportsTG
 
             'check vote file name is valid
             If Controller.IsValidFileName(newFileNameTextBox.Text) Then
-                Dim promptName As Boolean = False
+                Dim CanWrite As Boolean = False
 
 
                 ' Files are saved as <ProjectFolder>\Votes\<name>.csv. An existing file is
                 ' replaced only after the user confirms.
                 If IO.File.Exists(Controller.Preferences.ProjectFolder + "\Votes\" + newFileNameTextBox.Text + ".csv") Then
                     If MessageBox.Show("A Votes file with this name already exists." & Environment.NewLine & "Would you like to overwrite this file?", "File Exists", MessageBoxButton.YesNo) = MessageBoxResult.Yes Then
-                        promptName = True
+                        CanWrite = True
                     End If
                 Else
-                    promptName = True
+                    CanWrite = True
                 End If
 
-                If promptName Then
+                If CanWrite Then
                     'create file
                     Try
                         ' False opens the file for overwrite rather than append, so a confirmed

@@ -451,10 +451,10 @@ Public Class ManageVoteFilesCC
         End If
     End Sub
 
-    Private Sub MenuItemImportSP(sender As Object, e As RoutedEventArgs) Handles MenuItemImportSportsTG.Click
+    Private Sub MenuItemImportSportsTG_Click(sender As Object, e As RoutedEventArgs) Handles MenuItemImportSportsTG.Click
         If Directory.Exists(Controller.Preferences.ProjectFolder) Then
-            Dim Fusion As New ConvertVotesSportsTG
-            Fusion.ShowDialog()
+            Dim SportsTG As New ConvertVotesSportsTG
+            SportsTG.ShowDialog()
             UpdateDivisionList()
         Else
             Controller.LogEvent("ManageVoteFiles - Import From SportsTG", "Invalid Project Folder")

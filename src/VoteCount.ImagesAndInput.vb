@@ -483,7 +483,7 @@ Partial Public Class VoteCount
     ''' HANDLES KEYUP, SO EVERY SHORTCUT FIRES WHEN THE KEY IS RELEASED. ESCAPE, FULL SCREEN, L AND
     ''' B ARE HANDLED BEFORE THE KEY PRESS THROTTLE AND ARE NEVER HELD BACK BY IT.
     ''' </summary>
-    Private Sub Main_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyUp
+    Private Sub VoteCount_KeyUp(sender As Object, e As KeyEventArgs) Handles Me.KeyUp
 
         If e.Key = Input.Key.Escape Then
             Me.Close()
@@ -615,7 +615,7 @@ Partial Public Class VoteCount
 
     End Sub
 
-    Private Sub GridWrapper_MouseMove(sender As Object, e As Input.MouseEventArgs) Handles WindowVoteCount.PreviewMouseMove
+    Private Sub WindowVoteCount_PreviewMouseMove(sender As Object, e As Input.MouseEventArgs) Handles WindowVoteCount.PreviewMouseMove
         ' EACH MOVE RESTARTS THE IDLE TIMER. HIDECURSOR STOPS IT, SO THE CURSOR IS HIDDEN ONCE PER
         ' IDLE PERIOD.
         If TimerHideCursor.IsEnabled Then

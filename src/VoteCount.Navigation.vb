@@ -30,8 +30,8 @@ Partial Public Class VoteCount
     Private Sub UpdateScheduleList()
         ' Items are added in Schedule order, so a combo index is also a Schedule index, which the
         ' SelectionChanged handler relies on. Items are appended, not replaced.
-        For Each scho As Dictionary(Of String, String) In Schedule
-            Me.ComboBoxPresentationTitle.Items.Add(scho("PresentationTitle"))
+        For Each ScheduleItem As Dictionary(Of String, String) In Schedule
+            Me.ComboBoxPresentationTitle.Items.Add(ScheduleItem("PresentationTitle"))
         Next
     End Sub
 
@@ -69,11 +69,11 @@ Partial Public Class VoteCount
     ''' running on that property, and by default the final value is held after the animation ends.
     ''' </summary>
     Private Sub AnimateControl(ByVal ControltoAnimate As Object, ByVal ControlProperty As DependencyProperty, ByVal Milliseconds As Integer, ByVal FromValue As Integer, ByVal ToValue As Integer)
-        Dim doubleanim2 As New System.Windows.Media.Animation.DoubleAnimation()
-        doubleanim2.From = FromValue
-        doubleanim2.To = ToValue
-        doubleanim2.Duration = New Duration(TimeSpan.FromMilliseconds(Milliseconds))
-        ControltoAnimate.BeginAnimation(ControlProperty, doubleanim2)
+        Dim newAnimation As New System.Windows.Media.Animation.DoubleAnimation()
+        newAnimation.From = FromValue
+        newAnimation.To = ToValue
+        newAnimation.Duration = New Duration(TimeSpan.FromMilliseconds(Milliseconds))
+        ControltoAnimate.BeginAnimation(ControlProperty, newAnimation)
     End Sub
 
     Private Sub ButtonContinuePresentation_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ButtonContinuePresentation.Click, ButtonFinalResultsNextPresentation.Click

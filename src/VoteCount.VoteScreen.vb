@@ -160,8 +160,8 @@ Partial Public Class VoteCount
                         ' player without an entry in PlayerImageList keeps the empty picture
                         ' ClearVoteNames left.
                         If PlayerImageList.ContainsKey(RoundVotes.Values(CurrentMatch).Keys(VoteGetterPosition)) = True Then
-                            Dim playerImage2TextBox As Image = GridVotes.FindName("Image" & VoteGetterPosition & "VotePlayerPicture")
-                            playerImage2TextBox.Source = ConvertImageURLToImage(PlayerImageList.Item(RoundVotes.Values(CurrentMatch).Keys(VoteGetterPosition)), 300)
+                            Dim playerImage As Image = GridVotes.FindName("Image" & VoteGetterPosition & "VotePlayerPicture")
+                            playerImage.Source = ConvertImageURLToImage(PlayerImageList.Item(RoundVotes.Values(CurrentMatch).Keys(VoteGetterPosition)), 300)
                         End If
                     End If
                 Next
@@ -357,7 +357,7 @@ Partial Public Class VoteCount
             Dim playerVoteTitleObscureTextBox As TextBlock = GridVotes.FindName("TextBlock" & VoteGetterPosition & "VoteTitleObscure")
             Dim playerNameTextBox As TextBlock = GridVotes.FindName("TextBlock" & VoteGetterPosition & "VotePlayerName")
             Dim playerTotalTextBox As TextBlock = GridVotes.FindName("TextBlock" & VoteGetterPosition & "VotePlayerTotal")
-            Dim playerImageTextBox As Image = GridVotes.FindName("Image" & VoteGetterPosition & "VotePlayerPicture")
+            Dim playerImage As Image = GridVotes.FindName("Image" & VoteGetterPosition & "VotePlayerPicture")
 
             'Animate out the vote name and image
             If Controller.Preferences.VotesBeforeReveal = "Hide" Then
@@ -365,13 +365,13 @@ Partial Public Class VoteCount
             End If
             AnimateControl(playerNameTextBox, OpacityProperty, 200, 1, 0)
             AnimateControl(playerTotalTextBox, OpacityProperty, 200, 1, 0)
-            AnimateControl(playerImageTextBox, OpacityProperty, 200, 1, 0)
+            AnimateControl(playerImage, OpacityProperty, 200, 1, 0)
 
             'Clear the vote names
             playerVoteTitleTextBox.Text = Nothing
             playerNameTextBox.Text = Nothing
             playerTotalTextBox.Text = Nothing
-            playerImageTextBox.Source = Nothing
+            playerImage.Source = Nothing
 
             'Make the vote name and image hidden
             If Controller.Preferences.VotesBeforeReveal = "Hide" Then
@@ -382,7 +382,7 @@ Partial Public Class VoteCount
             End If
             playerNameTextBox.Visibility = Windows.Visibility.Hidden
             playerTotalTextBox.Visibility = Windows.Visibility.Hidden
-            playerImageTextBox.Visibility = Windows.Visibility.Collapsed
+            playerImage.Visibility = Windows.Visibility.Collapsed
 
             ' This is reset on every pass, so after the loop the reveal always restarts at the
             ' first slot.
