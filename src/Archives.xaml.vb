@@ -37,8 +37,7 @@ Public Class Archives
         If IO.Directory.Exists(Controller.Preferences().ProjectFolderVoteArchives) Then
 
             '===== Find Archive Folders =====
-            Dim tempArchives As New List(Of String)
-            tempArchives = IO.Directory.GetDirectories(Controller.Preferences().ProjectFolderVoteArchives).ToList()
+            Dim tempArchives As List(Of String) = IO.Directory.GetDirectories(Controller.Preferences().ProjectFolderVoteArchives).ToList()
 
             '===== Add archive names as radio buttons =====
             'check archives exist
@@ -189,8 +188,7 @@ Public Class Archives
         If SelectedArchiveVoteFiles.Count > 0 Then
 
             'get current file vote files
-            Dim tempCurrentVoteFiles As New List(Of String)
-            tempCurrentVoteFiles = IO.Directory.GetFiles(Controller.Preferences().ProjectFolderVotes, "*.csv").ToList()
+            Dim tempCurrentVoteFiles As List(Of String) = IO.Directory.GetFiles(Controller.Preferences().ProjectFolderVotes, "*.csv").ToList()
 
             'check if file already exists and report to user (cancel process if specified)
             Dim FileAlreadyExists As Boolean = False

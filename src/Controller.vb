@@ -158,9 +158,7 @@ Public Class Controller
         Dim newAnimation As System.Windows.Media.Animation.DoubleAnimation = New System.Windows.Media.Animation.DoubleAnimation()
         newAnimation.From = FromValue
         newAnimation.To = ToValue
-
-        Dim yAnimation As System.Windows.Media.Animation.DoubleAnimation = newAnimation
-        yAnimation.Duration = New Duration(TimeSpan.FromMilliseconds(Milliseconds))
+        newAnimation.Duration = New Duration(TimeSpan.FromMilliseconds(Milliseconds))
         ControltoAnimate.BeginAnimation(ControlProperty, newAnimation)
 
     End Sub

@@ -290,13 +290,11 @@ Public Class DatabaseControllerCustomSlides
     End Function
 
     Public Function GetSlideTextElements(SlideID As Integer) As List(Of Dictionary(Of String, String))
-        Dim Result As List(Of Dictionary(Of String, String)) = DBQuerySelect(QuerySelectCustomSlideText, SlideID)
-        Return Result
+        Return DBQuerySelect(QuerySelectCustomSlideText, SlideID)
     End Function
 
     Public Function GetSlideImageElements(SlideID As Integer) As List(Of Dictionary(Of String, String))
-        Dim Result As List(Of Dictionary(Of String, String)) = DBQuerySelect(QuerySelectCustomSlideImages, SlideID)
-        Return Result
+        Return DBQuerySelect(QuerySelectCustomSlideImages, SlideID)
     End Function
 
     Public Function GetSlideImageElementByImageID(ImageID As Integer) As Dictionary(Of String, String)
@@ -473,8 +471,7 @@ Public Class DatabaseControllerCustomSlides
         Inputs.Add(GroupName)
         ' Name is UNIQUE, so a duplicate name makes the insert throw. DBQueryInsert shows the
         ' error and returns -1.
-        Dim QueryResult As Integer = DBQueryInsert(QueryInsertCustomSlideGroup, Inputs)
-        Return QueryResult
+        Return DBQueryInsert(QueryInsertCustomSlideGroup, Inputs)
     End Function
 
     Public Sub AddSlideContentText(SlideID As Integer, SlideText As String)
@@ -536,8 +533,7 @@ Public Class DatabaseControllerCustomSlides
         Inputs.Add(Round)
         Inputs.Add(RoundPosition)
         Inputs.Add(OrderNumber)
-        Dim QueryResult As Integer = DBQueryInsert(QueryInsertCustomSlide, Inputs)
-        Return QueryResult
+        Return DBQueryInsert(QueryInsertCustomSlide, Inputs)
     End Function
 
     Sub DeleteSlide(SlideID As Integer)

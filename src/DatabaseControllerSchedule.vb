@@ -448,15 +448,13 @@ Public Class DatabaseControllerSchedule
         UpdateQueryList.Add(StartRound)
         UpdateQueryList.Add(ScheduleName)
         UpdateQueryList.Add(OrderNumber)
-        Dim Result As Integer = DBQueryInsert(QueryInsertScheduleItem, UpdateQueryList)
-        Return Result
+        Return DBQueryInsert(QueryInsertScheduleItem, UpdateQueryList)
     End Function
 
     Public Function AddSchedule(Name As String) As Integer
         Dim UpdateQueryList As New List(Of String)
         UpdateQueryList.Add(Name)
-        Dim Result As Integer = DBQueryInsert(QueryInsertSchedule, UpdateQueryList)
-        Return Result
+        Return DBQueryInsert(QueryInsertSchedule, UpdateQueryList)
     End Function
 
     Public Sub DeleteScheduleItem(ScheduleItemID As Integer)

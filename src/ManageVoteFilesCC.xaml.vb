@@ -542,7 +542,6 @@ Public Class ManageVoteFilesCC
         ' Always added last, after the archive groups, so it appears whether or not any archive
         ' exists.
         Dim SubMenuItem_CreateNewArchiveGroup As New MenuItem
-        SubMenuItem_CreateNewArchiveGroup = New MenuItem
         SubMenuItem_CreateNewArchiveGroup.Header = "Create New ..."
         AddHandler SubMenuItem_CreateNewArchiveGroup.Click, AddressOf NewArchiveGroup
         MenuItemMovetoArchive.Items.Add(SubMenuItem_CreateNewArchiveGroup)

@@ -30,9 +30,7 @@ Public Class RestoreBackup
 		SelectedBackupVoteFiles.Clear()
 
 		If Directory.Exists(System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\PelveTec\Backups\") Then
-			Dim BackupsList As New List(Of String)
-
-			BackupsList = Directory.GetDirectories(System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\PelveTec\Backups\").ToList
+			Dim BackupsList As List(Of String) = Directory.GetDirectories(System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\PelveTec\Backups\").ToList
 			' Sorted then reversed, so folders appear in descending name order, with the latest
 			' dated backup first.
 			BackupsList.Sort()
@@ -153,8 +151,7 @@ Public Class RestoreBackup
 	Private Sub ButtonRestore_Click(sender As Object, e As RoutedEventArgs) Handles ButtonRestore.Click
 
 		If SelectedBackupVoteFiles.Count > 0 Then
-			Dim VoteFilesList As New List(Of String)
-			VoteFilesList = Directory.GetFiles(Controller.Preferences.ProjectFolderVotes, "*.csv").ToList
+			Dim VoteFilesList As List(Of String) = Directory.GetFiles(Controller.Preferences.ProjectFolderVotes, "*.csv").ToList
 			Dim confirmOverwrite As Boolean = False
 			Dim confirmRestore As Boolean = True
 

@@ -28,8 +28,7 @@ Public Class ScheduleSettings
             ' The ID list is rebuilt in step with the rows. MoveUp and MoveDown find neighbours by
             ' position in it.
             ScheduleItemIDList.Clear()
-            Dim ScheduleItems As New List(Of Dictionary(Of String, String))
-            ScheduleItems = Controller.DatabaseSchedule.GetScheduleItemsByScheduleName(CurrentSchedule, False)
+            Dim ScheduleItems As List(Of Dictionary(Of String, String)) = Controller.DatabaseSchedule.GetScheduleItemsByScheduleName(CurrentSchedule, False)
             Dim n As Integer = 0
             Dim itemIsGood As Boolean = True
             For Each o As Dictionary(Of String, String) In ScheduleItems

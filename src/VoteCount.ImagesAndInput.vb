@@ -89,9 +89,6 @@ Partial Public Class VoteCount
         Dim RandArr As New List(Of String)
         Dim FinalArr As New List(Of String)
 
-        RandArr = New List(Of String)
-        Dim intCount As Integer = 0
-
         If Items.Count > 1 Then
             Dim RandomIndex As Integer
             For i = 0 To Ubound
@@ -179,8 +176,7 @@ Partial Public Class VoteCount
                 ' AN EMPTY LIST AT INDEX 0 LETS ROUND NUMBERS, WHICH START AT 1, INDEX
                 ' SPONSORIMAGEARRAY DIRECTLY. ROUNDS THEN SIT AT INDEXES 1 TO GETTOTALROUNDS.
                 SponsorImageArray.Add(New List(Of String))
-                Dim SponsorImages = New List(Of String)
-                SponsorImages = RandomiseArray(SponsorImageLocationList(ScheduleIndex))
+                Dim SponsorImages = RandomiseArray(SponsorImageLocationList(ScheduleIndex))
                 Dim SponsorImagesCopy = New List(Of String)
                 SponsorImagesCopy.AddRange(SponsorImages)
 
@@ -324,7 +320,6 @@ Partial Public Class VoteCount
 
                 If Controller.Preferences.BottomImage.Contains("Logo") Then
                     If IO.File.Exists(LogoImageLocationList(ScheduleIndex)(0)) Then
-                        Dim Background As New Windows.Media.LinearGradientBrush
                         If Controller.Preferences.UseGradient Then
                             BorderSponsorImageWrapper.Background = New Windows.Media.LinearGradientBrush(Controller.GetThemeColourEnd, Controller.GetThemeColourStart, New Windows.Point(0.5, 0), New Windows.Point(0.5, 1))
                             BorderSponsorImageWrapper.BorderThickness = New Thickness(0, 1, 0, 0)
@@ -369,8 +364,7 @@ Partial Public Class VoteCount
     End Function
 
     Private Function ConvertImageURLToImage(ByVal ImageURL As String, Optional ByVal Height As Integer = 0)
-        Dim ImageSource As BitmapImage = Controller.LoadImageIntoCache(ImageURL, Height)
-        Return ImageSource
+        Return Controller.LoadImageIntoCache(ImageURL, Height)
     End Function
 
     ''' <summary>

@@ -421,8 +421,7 @@ Partial Public Class VoteCount
             If ButtonsHidden = False Then
                 ViewboxFinalResultsButtons.Visibility = Windows.Visibility.Visible
             End If
-            ' The placeholder is always replaced by one of the two branches below.
-            Dim FinalResultsScreenContent As Object = New Object()
+            Dim FinalResultsScreenContent As Object
             If VoteTotalsHidden = True Then
                 FinalResultsScreenContent = New FinalResults(Schedule(ScheduleIndex)("PresentationTitle") & " Results", New Dictionary(Of String, Integer), New Dictionary(Of String, String), BackgroundImageLocation)
             Else
