@@ -149,11 +149,11 @@ Partial Public Class PreferencesDialog
             ' The stored codes are 1, 3, 5 for that many players, 0 for All and -1 for Skip.
             ' LoadPreferences maps the same numbers back.
             If RadioButtonFinalResultsPlayersToShow1.IsChecked Then
-                Controller.Preferences.FinalResultsPlayersToShow = 1
+                Controller.Preferences.FinalResultsPlayersToShow = Constants.FinalResultsHoistPlayers.Winner
             ElseIf RadioButtonFinalResultsPlayersToShow3.IsChecked Then
-                Controller.Preferences.FinalResultsPlayersToShow = 3
+                Controller.Preferences.FinalResultsPlayersToShow = Constants.FinalResultsHoistPlayers.TopThree
             ElseIf RadioButtonFinalResultsPlayersToShow5.IsChecked Then
-                Controller.Preferences.FinalResultsPlayersToShow = 5
+                Controller.Preferences.FinalResultsPlayersToShow = Constants.FinalResultsHoistPlayers.Fixed5
             ElseIf RadioButtonFinalResultsPlayersToShowAll.IsChecked Then
                 Controller.Preferences.FinalResultsPlayersToShow = 0
             ElseIf RadioButtonFinalResultsPlayersToShowSkip.IsChecked Then
@@ -354,11 +354,11 @@ Partial Public Class PreferencesDialog
         CheckBoxOpacityOnSlideBackgrounds.IsChecked = Controller.Preferences.OpacityOnSlideBackgrounds
 
         ' 0 means All and -1 means Skip. Any other number leaves the group unchecked.
-        If Controller.Preferences.FinalResultsPlayersToShow = 1 Then
+        If Controller.Preferences.FinalResultsPlayersToShow = Constants.FinalResultsHoistPlayers.Winner Then
             RadioButtonFinalResultsPlayersToShow1.IsChecked = True
-        ElseIf Controller.Preferences.FinalResultsPlayersToShow = 3 Then
+        ElseIf Controller.Preferences.FinalResultsPlayersToShow = Constants.FinalResultsHoistPlayers.TopThree Then
             RadioButtonFinalResultsPlayersToShow3.IsChecked = True
-        ElseIf Controller.Preferences.FinalResultsPlayersToShow = 5 Then
+        ElseIf Controller.Preferences.FinalResultsPlayersToShow = Constants.FinalResultsHoistPlayers.Fixed5 Then
             RadioButtonFinalResultsPlayersToShow5.IsChecked = True
         ElseIf Controller.Preferences.FinalResultsPlayersToShow = 0 Then
             RadioButtonFinalResultsPlayersToShowAll.IsChecked = True

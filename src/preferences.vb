@@ -37,7 +37,7 @@ Public Class Preferences
     Private PrefMaxPlayers As Integer = 10
     Private PrefDisplayOrder As String = "Asc"
     Private PrefRevealOrder As String = "Asc"
-    Private PrefFinalResultsPlayersToShow As Integer = 3
+    Private PrefFinalResultsPlayersToShow As Integer = Constants.FinalResultsHoistPlayers.TopThree
     Private PrefFinalResultsShowBackgroundImage As Boolean = False
     Private PrefFontHeadings As String = "Cambria"
     Private PrefFontVotes As String = "Cambria"
@@ -1162,7 +1162,7 @@ Public Class Preferences
         PrefMaxPlayers = 10
         PrefDisplayOrder = "Asc"
         PrefRevealOrder = "Asc"
-        PrefFinalResultsPlayersToShow = 3
+        PrefFinalResultsPlayersToShow = Constants.FinalResultsHoistPlayers.TopThree
         PrefFontHeadings = "Cambria"
         PrefFontVotes = "Cambria"
         PrefHeaderImage = "Logo"
