@@ -13,14 +13,14 @@ Partial Public Class VoteCount
 #Region "Functions"
 
     ''' <summary>
-    ''' TOGGLES BETWEEN THE FULL LEADERBOARD AND THE MATCH VIEW. THE CLOSE LINK AND THE FINAL
-    ''' RESULTS BUTTON SHARE THIS HANDLER.
+    ''' Toggles between the full leaderboard and the match view. The close link and the final
+    ''' results button share this handler.
     ''' </summary>
     Private Sub ButtonFullLeaderboard_Click(sender As Object, e As EventArgs) Handles ButtonFullLeaderboard.Click, HyperlinkCloseFullLeaderboard.Click, ButtonFinalResultsFullLeaderboard.Click
 
         If FullLeaderboardActive Then
-            ' ELEMENTATORDEFAULT GIVES NOTHING INSTEAD OF THROWING WHEN THE ROUND HAS NO MATCH AT
-            ' CURRENTMATCH.
+            ' ElementAtOrDefault gives Nothing instead of throwing when the round has no match at
+            ' CurrentMatch.
             TextBlockMatchName.Text = RoundVotes.Keys.ElementAtOrDefault(CurrentMatch)
             TextBlockMatchHeading.Visibility = Windows.Visibility.Visible
             GridMatchMarkers.Visibility = Windows.Visibility.Visible
@@ -28,11 +28,11 @@ Partial Public Class VoteCount
             TextBoxRound.IsReadOnly = False
             FullLeaderboardActive = False
 
-            ' DISCARDS THE BOARD THAT WAS SHOWN. A NEW ONE IS BUILT FROM THE CURRENT LEADERBOARD
-            ' EACH TIME IT OPENS.
+            ' Discards the board that was shown. A new one is built from the current leaderboard
+            ' each time it opens.
             FullLeaderboardContent = New FullLeaderboard2
 
-            ' BUTTONS ARE ONLY SWAPPED WHEN NOT HIDDEN, SO A HIDDEN STATE SET WITH B IS KEPT.
+            ' Buttons are only swapped when not hidden, so a hidden state set with B is kept.
             If ButtonsHidden = False Then
                 Me.ButtonNextMatch.Visibility = Windows.Visibility.Visible
                 Me.ButtonPreviousMatch.Visibility = Windows.Visibility.Visible
@@ -56,11 +56,11 @@ Partial Public Class VoteCount
             TextBlockMatchName.Text = "Full Leaderboard"
             TextBlockMatchHeading.Visibility = Windows.Visibility.Hidden
             GridMatchMarkers.Visibility = Windows.Visibility.Hidden
-            ' THE ROUND CANNOT BE CHANGED WHILE THE LEADERBOARD IS SHOWN.
+            ' The round cannot be changed while the leaderboard is shown.
             TextBoxRound.IsReadOnly = True
             DockPanelFullLeaderboard.Visibility = Windows.Visibility.Visible
 
-            ' WITH TOTALS HIDDEN THE BOARD GETS AN EMPTY DICTIONARY, SO NO VOTE COUNTS REACH IT.
+            ' With totals hidden the board gets an empty dictionary, so no vote counts reach it.
             If VoteTotalsHidden Then
                 FullLeaderboardContent = New FullLeaderboard2(New Dictionary(Of String, Integer), True)
             Else
@@ -75,10 +75,10 @@ Partial Public Class VoteCount
     End Sub
 
     ''' <summary>
-    ''' RETURNS A NEW LIST IN RANDOM ORDER, DRAWING EACH ITEM ONCE, SO THE CALLER CAN CHANGE IT
-    ''' WITHOUT TOUCHING ITEMS. NUMBERTORETURN ONLY TRIMS WHEN IT IS FROM 1 TO COUNT-1. OTHERWISE
-    ''' ALL ITEMS COME BACK. E.G. 5 ITEMS AND 3 GIVE 3 DISTINCT ITEMS, WHILE 5 OR -1 GIVE ALL 5
-    ''' SHUFFLED.
+    ''' Returns a new list in random order, drawing each item once, so the caller can change it
+    ''' without touching Items. NumberToReturn only trims when it is from 1 to Count-1. Otherwise
+    ''' all items come back. E.g. 5 items and 3 give 3 distinct items, while 5 or -1 give all 5
+    ''' shuffled.
     ''' </summary>
     Private Function RandomiseArray(ByVal Items As List(Of String), Optional ByVal NumberToReturn As Integer = -1) As List(Of String)
         Dim Ubound As Integer = Items.Count - 1
@@ -104,7 +104,7 @@ Partial Public Class VoteCount
                 RandArr = FinalArr
             End If
         Else
-            ' ZERO OR ONE ITEM COMES BACK AS A COPY IN ITS ORIGINAL ORDER.
+            ' Zero or one item comes back as a copy in its original order.
             RandArr = Items
         End If
 
@@ -115,15 +115,15 @@ Partial Public Class VoteCount
     End Function
 
     Private Sub UpdateSponsorImages()
-        'THIS ASSUMES THAT THE SPONSOR IMAGES ARRAY IS ALREADY INITIALISED ON VOTE COUNT
+        'This assumes that the sponsor images array is already initialised on vote count
         Try
-            ' A ROUND NOT IN ROUNDNAMES, OR BEYOND THE BUILT LISTS, LEAVES THE CURRENT IMAGES AS
-            ' THEY ARE.
+            ' A round not in RoundNames, or beyond the built lists, leaves the current images as
+            ' they are.
             If RoundNames.Contains(CurrentRound.ToString) AndAlso SponsorImageArray.Count >= CurrentRound Then
                 Dim SponsorCounter As Integer = 0
-                ' SLOTS ARE READ IN THE ORDER THEY WERE FILLED: BOTTOM IMAGES FIRST, THEN THE
-                ' HEADER. SPONSORCOUNTER MOVES ON EVEN WHEN A SLOT IS MISSING OR BLANK, SO LATER
-                ' SLOTS KEEP THEIR POSITION.
+                ' Slots are read in the order they were filled: bottom images first, then the
+                ' header. SponsorCounter moves on even when a slot is missing or blank, so later
+                ' slots keep their position.
                 If Controller.Preferences.BottomImage.Contains("Sponsor") And Not Controller.Preferences.BottomImage.Contains("Logo") Then
                     If SponsorImageArray(CurrentRound).Count > 0 Then
                         If Not String.IsNullOrWhiteSpace(SponsorImageArray(CurrentRound)(SponsorCounter)) Then
@@ -149,9 +149,9 @@ Partial Public Class VoteCount
                 End If
 
                 If Controller.Preferences.HeaderImage = "Sponsor" Then
-                    ' WITH ONE OR TWO SOURCE IMAGES A ROUND HOLDS FEWER ENTRIES THAN SLOTS, SO THE
-                    ' HEADER IS ONLY SET WHEN AN ENTRY EXISTS FOR IT. A BLANK ENTRY LEAVES THE
-                    ' PREVIOUS IMAGE SHOWING.
+                    ' With one or two source images a round holds fewer entries than slots, so the
+                    ' header is only set when an entry exists for it. A blank entry leaves the
+                    ' previous image showing.
                     If SponsorImageArray(CurrentRound).Count >= SponsorCounter + 1 Then
                         If Not String.IsNullOrWhiteSpace(SponsorImageArray(CurrentRound)(SponsorCounter)) Then
                             ImageHeader.Source = ConvertImageURLToImage(SponsorImageArray(CurrentRound)(SponsorCounter), 300)
@@ -161,7 +161,7 @@ Partial Public Class VoteCount
                 End If
             End If
         Catch ex As Exception
-            ' ERRORS ARE ONLY LOGGED HERE. NO MESSAGE BOX IS SHOWN.
+            ' Errors are only logged here. No message box is shown.
             Controller.LogEvent("VoteCount - UpdateSponsorImages", ex)
         End Try
 
@@ -173,8 +173,8 @@ Partial Public Class VoteCount
 
             If SponsorImageLocationList(ScheduleIndex).Count >= 1 Then
                 BorderSponsorImageWrapper.Visibility = Windows.Visibility.Visible
-                ' AN EMPTY LIST AT INDEX 0 LETS ROUND NUMBERS, WHICH START AT 1, INDEX
-                ' SPONSORIMAGEARRAY DIRECTLY. ROUNDS THEN SIT AT INDEXES 1 TO GETTOTALROUNDS.
+                ' An empty list at index 0 lets round numbers, which start at 1, index
+                ' SponsorImageArray directly. Rounds then sit at indexes 1 to GetTotalRounds.
                 SponsorImageArray.Add(New List(Of String))
                 Dim SponsorImages = RandomiseArray(SponsorImageLocationList(ScheduleIndex))
                 Dim SponsorImagesCopy = New List(Of String)
@@ -186,8 +186,8 @@ Partial Public Class VoteCount
                         BorderSponsorImageWrapper.BorderThickness = New Thickness(0, 1, 0, 0)
                         BorderSponsorImageWrapper.Background.Opacity = 0.85
                     Else
-                        ' WITHOUT A GRADIENT BOTH STOPS USE THE START COLOUR, AND A THICKER TOP
-                        ' BORDER IN THE END COLOUR MARKS THE EDGE.
+                        ' Without a gradient both stops use the start colour, and a thicker top
+                        ' border in the end colour marks the edge.
                         BorderSponsorImageWrapper.Background = New Windows.Media.LinearGradientBrush(Controller.GetThemeColourStart, Controller.GetThemeColourStart, New Windows.Point(0.5, 0), New Windows.Point(0.5, 1))
                         BorderSponsorImageWrapper.BorderBrush = New Windows.Media.SolidColorBrush(Controller.GetThemeColourEnd)
                         BorderSponsorImageWrapper.BorderThickness = New Thickness(0, 5, 0, 0)
@@ -203,7 +203,7 @@ Partial Public Class VoteCount
 
                 Select Case SponsorImageLocationList(ScheduleIndex).Count
                     Case 1
-                        'ONLY ONE IMAGE
+                        'Only one image
                         For i = 0 To Votes.GetTotalRounds - 1
                             Dim SponsorImagePaths = New List(Of String)
                             SponsorImagePaths.Add(SponsorImages(0))
@@ -211,7 +211,7 @@ Partial Public Class VoteCount
                         Next
 
                     Case 2
-                        'TWO IMAGES
+                        'Two images
                         For i = 0 To Votes.GetTotalRounds - 1
                             Dim SponsorImagePaths = New List(Of String)
                             SponsorImagePaths.Add(SponsorImages(0))
@@ -219,18 +219,18 @@ Partial Public Class VoteCount
                             SponsorImageArray.Add(SponsorImagePaths)
                         Next
 
-                    ' CASE 2 IS MATCHED FIRST, SO THIS BRANCH ONLY SEES THREE OR MORE IMAGES.
+                    ' Case 2 is matched first, so this branch only sees three or more images.
                     Case Is >= 2
-                        'THREE OR MORE IMAGES
+                        'Three or more images
                         For i = 0 To Votes.GetTotalRounds - 1
                             Dim SponsorImagePaths = New List(Of String)
 
-                            'WORK OUT THE NUMBER OF STATIC IMAGES TO DISPLAY
+                            'Work out the number of static images to display
                             Dim NumberStaticImages As Integer = 0
-                            ' ONE SLOT FOR A SPONSOR HEADER, ONE FOR A BOTTOM BAR SHARED WITH THE
-                            ' LOGO, TWO FOR A SPONSOR-ONLY BOTTOM BAR. E.G. A SPONSOR HEADER WITH
-                            ' A SPONSOR-ONLY BOTTOM BAR GIVES 3 PER ROUND. THIS ORDER MUST MATCH
-                            ' HOW UPDATESPONSORIMAGES READS THE SLOTS.
+                            ' One slot for a sponsor header, one for a bottom bar shared with the
+                            ' logo, two for a sponsor-only bottom bar. E.g. a sponsor header with
+                            ' a sponsor-only bottom bar gives 3 per round. This order must match
+                            ' how UpdateSponsorImages reads the slots.
                             If Controller.Preferences.HeaderImage.Contains("Sponsor") Then NumberStaticImages += 1
                             If Controller.Preferences.BottomImage.Contains("Sponsor") Then
                                 If Controller.Preferences.BottomImage.Contains("Logo") Then
@@ -241,10 +241,10 @@ Partial Public Class VoteCount
 
                             End If
 
-                            ' TAKES FROM THE FRONT OF THE SHUFFLED LIST AND REFILLS FROM THE COPY
-                            ' WHEN IT RUNS OUT. EACH ROUND CARRIES ON WHERE THE LAST STOPPED, IN
-                            ' THE SAME ORDER. E.G. FOUR IMAGES A B C D WITH THREE SLOTS GIVE ROUND
-                            ' 1 A B C, ROUND 2 D A B, ROUND 3 C D A.
+                            ' Takes from the front of the shuffled list and refills from the copy
+                            ' when it runs out. Each round carries on where the last stopped, in
+                            ' the same order. E.g. four images A B C D with three slots give round
+                            ' 1 A B C, round 2 D A B, round 3 C D A.
                             For x = 0 To NumberStaticImages - 1
                                 If SponsorImages.Count > 0 Then
                                     SponsorImagePaths.Add(SponsorImages(0))
@@ -276,7 +276,7 @@ Partial Public Class VoteCount
     Public Sub InitialisePlayerImages()
 
         For Each ImageLocation In PlayerImageLocationList(ScheduleIndex)
-            ' KEYED BY FILE NAME WITHOUT EXTENSION, SO A PLAYER IMAGE IS FOUND BY THAT NAME.
+            ' Keyed by file name without extension, so a player image is found by that name.
             PlayerImageList.Add(Path.GetFileNameWithoutExtension(ImageLocation), ImageLocation)
         Next
 
@@ -292,8 +292,8 @@ Partial Public Class VoteCount
                 GridWrapper.Background.Opacity = Controller.Preferences.BackgroundOpacity
             End If
 
-            ' THE INDEX MOVES ON AFTER USE AND WRAPS AFTER THE LAST IMAGE, SO EACH CALL SHOWS THE
-            ' NEXT BACKGROUND. E.G. THREE IMAGES GO 0, 1, 2, 0.
+            ' The index moves on after use and wraps after the last image, so each call shows the
+            ' next background. E.g. three images go 0, 1, 2, 0.
             If BackgroundImageLocationList(ScheduleIndex).Count - 1 = CurrentBackgroundIndex Then
                 CurrentBackgroundIndex = 0
             Else
@@ -308,8 +308,8 @@ Partial Public Class VoteCount
 
     Public Sub InitialiseLogoImages()
         Try
-            ' ONLY THE FIRST LOGO IS USED. A MISSING FILE LEAVES THE HEADER AND BOTTOM BAR
-            ' UNCHANGED.
+            ' Only the first logo is used. A missing file leaves the header and bottom bar
+            ' unchanged.
             If LogoImageLocationList(ScheduleIndex).Count > 0 Then
                 If Controller.Preferences.HeaderImage = "Logo" And Not Controller.IsDemoMode() Then
                     If IO.File.Exists(LogoImageLocationList(ScheduleIndex)(0)) Then
@@ -330,8 +330,8 @@ Partial Public Class VoteCount
                         End If
                         BorderSponsorImageWrapper.Background.Opacity = 0.8
 
-                        ' THE LOGO TAKES IMAGESPONSOR1. WHEN THE BOTTOM BAR HAS BOTH LOGO AND
-                        ' SPONSOR, UPDATESPONSORIMAGES PUTS THE SPONSOR IN IMAGESPONSOR2.
+                        ' The logo takes ImageSponsor1. When the bottom bar has both logo and
+                        ' sponsor, UpdateSponsorImages puts the sponsor in ImageSponsor2.
                         ImageSponsor1.Source = ConvertImageURLToImage(LogoImageLocationList(ScheduleIndex)(0), 300)
                     End If
                 End If
@@ -345,8 +345,8 @@ Partial Public Class VoteCount
 
     Private Sub ClearImages()
         PlayerImageList.Clear()
-        ' THIS ALSO REMOVES THE PLACEHOLDER AT INDEX 0. INITIALISESPONSORIMAGES MUST RUN AGAIN
-        ' BEFORE UPDATESPONSORIMAGES CAN FIND ANY ROUND.
+        ' This also removes the placeholder at index 0. InitialiseSponsorImages must run again
+        ' before UpdateSponsorImages can find any round.
         SponsorImageArray.Clear()
         ImageHeader.Source = Nothing
         ImageSponsor1.Source = Nothing
@@ -368,11 +368,11 @@ Partial Public Class VoteCount
     End Function
 
     ''' <summary>
-    ''' FOCUSABLE IS TURNED OFF WHEN ENTER OR SPACE LEAVES THE BOX, SO A CLICK HAS TO TURN IT BACK
-    ''' ON.
+    ''' Focusable is turned off when Enter or Space leaves the box, so a click has to turn it back
+    ''' on.
     ''' </summary>
     Private Sub TextBoxRound_MouseLeftButtonUp(sender As Object, e As Input.MouseButtonEventArgs) Handles TextBoxRound.MouseLeftButtonUp
-        'ALLOWS THE TEXTBOX TO BE FOCUSED WHEN CLICKED
+        'Allows the textbox to be focused when clicked
         TextBoxRound.Focusable = True
         TextBoxRound.Focus()
     End Sub
@@ -380,9 +380,9 @@ Partial Public Class VoteCount
     Private Sub TextBoxRound_TextChanged(sender As Object, e As EventArgs) Handles TextBoxRound.TextChanged
         Try
             If IsNumeric(sender.Text) Then
-                ' A KNOWN ROUND WITH AT LEAST ONE MATCH OPENS AT ITS FIRST MATCH. PREVIOUS MATCH
-                ' IS THEREFORE DISABLED, AND THE ROUND BUTTONS ARE DISABLED AT EITHER END OF THE
-                ' ROUNDS.
+                ' A known round with at least one match opens at its first match. Previous match
+                ' is therefore disabled, and the round buttons are disabled at either end of the
+                ' rounds.
                 If RoundNames.Contains(sender.Text) AndAlso AllVotesByRound(sender.Text).Count > 0 Then
                     Dim NewNumber As Integer = sender.Text
                     CurrentRound = NewNumber
@@ -420,8 +420,8 @@ Partial Public Class VoteCount
                     ButtonPreviousRound.IsEnabled = False
                     ButtonContinuePresentation.IsEnabled = False
 
-                    ' A ROUND FROM 1 TO GETTOTALROUNDS WITH NO MATCHES STILL ALLOWS STEPPING TO
-                    ' ANOTHER ROUND OR CONTINUING.
+                    ' A round from 1 to GetTotalRounds with no matches still allows stepping to
+                    ' another round or continuing.
                     If (sender.Text > 0 And sender.Text <= Votes.GetTotalRounds) Then
                         ButtonPreviousRound.IsEnabled = True
                         ButtonNextRound.IsEnabled = True
@@ -429,10 +429,10 @@ Partial Public Class VoteCount
                     End If
                 End If
             Else
-                ' AN EMPTY BOX IS TREATED AS STILL BEING TYPED. THE BUTTONS ARE DISABLED, BUT THE
-                ' CURRENT VOTES STAY ON SCREEN.
+                ' An empty box is treated as still being typed. The buttons are disabled, but the
+                ' current votes stay on screen.
                 If String.IsNullOrWhiteSpace(TextBoxRound.Text) Then
-                    'CLEAR VOTES ETC. - NOT VALID YET
+                    'Clear votes etc. - not valid yet
                     ButtonNextMatch.IsEnabled = False
                     ButtonPreviousMatch.IsEnabled = False
                     ButtonNextRound.IsEnabled = False
@@ -465,7 +465,7 @@ Partial Public Class VoteCount
     End Sub
 
     Private Sub VoteCount_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
-        ' STOPS EVERY TIMER SO NO TICK RUNS AFTER THE WINDOW CLOSES.
+        ' Stops every timer so no tick runs after the window closes.
         Timer.Stop()
         DisableAutoRun()
         TimerDisableKeyPress.Stop()
@@ -474,8 +474,8 @@ Partial Public Class VoteCount
     End Sub
 
     ''' <summary>
-    ''' HANDLES KEYUP, SO EVERY SHORTCUT FIRES WHEN THE KEY IS RELEASED. ESCAPE, FULL SCREEN, L AND
-    ''' B ARE HANDLED BEFORE THE KEY PRESS THROTTLE AND ARE NEVER HELD BACK BY IT.
+    ''' Handles KeyUp, so every shortcut fires when the key is released. Escape, full screen, L and
+    ''' B are handled before the key press throttle and are never held back by it.
     ''' </summary>
     Private Sub VoteCount_KeyUp(sender As Object, e As KeyEventArgs) Handles Me.KeyUp
 
@@ -483,7 +483,7 @@ Partial Public Class VoteCount
             Me.Close()
         End If
 
-        ' AND BINDS TIGHTER THAN OR, SO THIS IS CTRL+F, OR F12 ON ITS OWN.
+        ' And binds tighter than Or, so this is Ctrl+F, or F12 on its own.
         If My.Computer.Keyboard.CtrlKeyDown And e.Key = Input.Key.F Or e.Key = Input.Key.F12 Then
             If IsFull = True Then
                 SetFullScreen(False)
@@ -492,7 +492,7 @@ Partial Public Class VoteCount
             End If
         End If
 
-        ' L IS BLOCKED DURING A CUSTOM SLIDE AND ON A FINAL RESULTS SCREEN THAT SHOWS NO PLAYERS.
+        ' L is blocked during a custom slide and on a final results screen that shows no players.
         If e.Key = Input.Key.L And Not CustomSlideActive And Not (FinalResultsScreenActive And Controller.Preferences.FinalResultsPlayersToShow = 0) Then
             ButtonFullLeaderboard.RaiseEvent(New RoutedEventArgs(Primitives.ButtonBase.ClickEvent))
         End If
@@ -501,9 +501,9 @@ Partial Public Class VoteCount
             ToggleButtonVisibility("")
         End If
 
-        ' ONCE A KEY GETS THROUGH, TIMERDISABLEKEYPRESS STARTS AND FURTHER KEYS IN THIS BLOCK ARE
-        ' IGNORED UNTIL DISABLEKEYPRESS STOPS IT. THE TIMER STARTS EVEN IF THE KEY MATCHED
-        ' NOTHING.
+        ' Once a key gets through, TimerDisableKeyPress starts and further keys in this block are
+        ' ignored until DisableKeyPress stops it. The timer starts even if the key matched
+        ' nothing.
         If Not TimerDisableKeyPress.IsEnabled Then
 
             If Not FullLeaderboardActive And Not FinalResultsScreenActive Then
@@ -512,13 +512,13 @@ Partial Public Class VoteCount
                     ToggleVoteTotalsVisibility("")
                 End If
 
-                ' IGNORED WHILE AUTO RUN IS ACTIVE.
+                ' Ignored while auto run is active.
                 If (e.Key = Input.Key.Enter Or e.Key = Input.Key.Space) And Not AutoRunActive Then
                     If Not TextBoxRound.IsFocused Then
                         If ButtonContinuePresentation.IsEnabled = True Then ButtonContinuePresentation.RaiseEvent(New RoutedEventArgs(Primitives.ButtonBase.ClickEvent))
                     Else
-                        ' IF THE ROUND BOX HAS FOCUS, FOCUS MOVES TO THE CONTINUE BUTTON AND THE
-                        ' BOX IS MADE UNFOCUSABLE SO LATER KEYS ARE NOT TYPED INTO IT.
+                        ' If the round box has focus, focus moves to the Continue button and the
+                        ' box is made unfocusable so later keys are not typed into it.
                         TextBoxRound.Focusable = False
                         ButtonContinuePresentation.Focus()
                         If ButtonContinuePresentation.IsEnabled = True Then ButtonContinuePresentation.RaiseEvent(New RoutedEventArgs(Primitives.ButtonBase.ClickEvent))
@@ -533,8 +533,8 @@ Partial Public Class VoteCount
                     ButtonNextMatch.RaiseEvent(New RoutedEventArgs(Primitives.ButtonBase.ClickEvent))
                 End If
 
-                ' UP AND DOWN WITHOUT CTRL CHANGE THE ROUND. WITH CTRL THEY MOVE BETWEEN SCHEDULED
-                ' PRESENTATIONS INSTEAD.
+                ' Up and Down without Ctrl change the round. With Ctrl they move between scheduled
+                ' presentations instead.
                 If Not My.Computer.Keyboard.CtrlKeyDown And e.Key = Input.Key.Down Then
                     ButtonPreviousRound.RaiseEvent(New RoutedEventArgs(Primitives.ButtonBase.ClickEvent))
                 End If
@@ -559,8 +559,8 @@ Partial Public Class VoteCount
 
             End If
 
-            ' LEADERBOARD AND FINAL RESULTS KEYS ARE IGNORED UNTIL PAUSEONFINALRESULTS STOPS
-            ' TIMERPAUSEONFINALRESULTS.
+            ' Leaderboard and final results keys are ignored until PauseOnFinalResults stops
+            ' TimerPauseOnFinalResults.
             If FullLeaderboardActive And Not TimerPauseOnFinalResults.IsEnabled Then
 
                 If e.Key = Input.Key.Left Then
@@ -597,8 +597,8 @@ Partial Public Class VoteCount
             TimerDisableKeyPress.Start()
         End If
 
-        ' A STARTS AUTO RUN AND TAKES THE FIRST STEP AT ONCE. ANY OTHER KEY STOPS AUTO RUN, EXCEPT
-        ' RELEASING CTRL ON ITS OWN. THIS PART IS OUTSIDE THE THROTTLE.
+        ' A starts auto run and takes the first step at once. Any other key stops auto run, except
+        ' releasing Ctrl on its own. This part is outside the throttle.
         If e.Key = Input.Key.A Then
             EnableAutoRun(True)
         ElseIf e.Key <> Input.Key.LeftCtrl And e.Key <> Input.Key.RightCtrl Then
@@ -610,8 +610,8 @@ Partial Public Class VoteCount
     End Sub
 
     Private Sub WindowVoteCount_PreviewMouseMove(sender As Object, e As Input.MouseEventArgs) Handles WindowVoteCount.PreviewMouseMove
-        ' EACH MOVE RESTARTS THE IDLE TIMER. HIDECURSOR STOPS IT, SO THE CURSOR IS HIDDEN ONCE PER
-        ' IDLE PERIOD.
+        ' Each move restarts the idle timer. HideCursor stops it, so the cursor is hidden once per
+        ' idle period.
         If TimerHideCursor.IsEnabled Then
             TimerHideCursor.Stop()
             WindowVoteCount.Cursor = Cursors.Arrow
@@ -635,8 +635,8 @@ Partial Public Class VoteCount
     End Function
 
     ''' <summary>
-    ''' THE INTERVAL IS READ FROM PREFERENCES ON EACH START. THE TIMER IS STOPPED FIRST SO THE NEW
-    ''' INTERVAL COUNTS FROM NOW.
+    ''' The interval is read from preferences on each start. The timer is stopped first so the new
+    ''' interval counts from now.
     ''' </summary>
     Private Sub EnableAutoRun(ByVal SkipFirstInterval As Boolean)
         TimerAutoRun.Stop()
