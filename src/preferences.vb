@@ -814,7 +814,7 @@ Public Class Preferences
                         End If
                     End If
                     If (sPref.ContainsKey("ThemeColour1")) Then
-                        Dim Temp As String
+                        Dim Temp As Integer
                         ' Everything after the first character must parse as a hex Integer, and
                         ' the first character must be "#". Up to eight digits pass, so both
                         ' "#0000B9" and "#FF000000" are kept, while "0000B9" or nine or more
@@ -827,7 +827,7 @@ Public Class Preferences
                         End If
                     End If
                     If (sPref.ContainsKey("ThemeColour2")) Then
-                        Dim Temp As String
+                        Dim Temp As Integer
                         ' Same rule as ThemeColour1, including the empty-value case ending the
                         ' load.
                         If (Integer.TryParse(sPref("ThemeColour2").Substring(1), System.Globalization.NumberStyles.HexNumber, Nothing, Temp)) Then
@@ -837,7 +837,7 @@ Public Class Preferences
                         End If
                     End If
                     If (sPref.ContainsKey("TextColour")) Then
-                        Dim Temp As String
+                        Dim Temp As Integer
                         ' Same rule as ThemeColour1; eight digits are needed to keep the leading
                         ' alpha pair of the default.
                         If (Integer.TryParse(sPref("TextColour").Substring(1), System.Globalization.NumberStyles.HexNumber, Nothing, Temp)) Then
