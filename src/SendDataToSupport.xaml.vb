@@ -132,9 +132,7 @@ Partial Public Class SendDataToSupport
 
             ' The Boolean returned here is the only signal of success that DoWork and
             ' bgworker_Finished act on.
-            Dim ReturnValue As Boolean = Controller.SendEmail("application@helpdesk.example", "support@helpdesk.example", "New Support Data Submission - " & FromName, Body, ZipLocation, False)
-
-            Return ReturnValue
+            Return Controller.SendEmail("application@helpdesk.example", "support@helpdesk.example", "New Support Data Submission - " & FromName, Body, ZipLocation, False)
 
         End If
 

@@ -628,9 +628,9 @@ Partial Public Class VoteCount
 
 
     Private Function ConvertHexCodeToColor(ByVal ColorCode As String) As Color
-        Dim converter = System.Windows.Media.ColorConverter.ConvertFromString(ColorCode)
-        If converter IsNot Nothing Then
-            Return CType(converter, Color)
+        Dim newColor = System.Windows.Media.ColorConverter.ConvertFromString(ColorCode)
+        If newColor IsNot Nothing Then
+            Return CType(newColor, Color)
         End If
     End Function
 
